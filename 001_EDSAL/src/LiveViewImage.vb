@@ -124,9 +124,9 @@ Public Class LiveViewImage
     ''' Call this only after a successful Fill, because _Buffer is Nothing before that. The stream
     ''' stays open because GDI+ needs it for the lifetime of the returned Image.
     ''' </summary>
-    Public Function [GetImage]() As Image
+    Public Function [GetImage]() As Drawing.Image
         Dim MemoryStream As New MemoryStream(_Buffer)
-        Return Image.[FromStream](MemoryStream, True, False)
+        Return Drawing.Image.[FromStream](MemoryStream, True, False)
     End Function
 
 #End Region

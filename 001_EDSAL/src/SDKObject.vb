@@ -32,7 +32,7 @@ Public MustInherit Class SDKObject
         ' errors are swallowed so Dispose does not throw.
         Me._DisposedValue = True
     End Sub
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overloads Sub Dispose() Implements IDisposable.Dispose
         ' Do not change this code.  Put cleanup code in Dispose(disposing As Boolean) above.
         Dispose(True)
         GC.SuppressFinalize(Me)
@@ -47,7 +47,7 @@ Public MustInherit Class SDKObject
     ''' Asks the camera for the property's size and data type first, and writes only if that
     ''' query returns 0. The write uses the type the camera reports, not the type of Data.
     ''' </summary>
-    Public Function SetProperty(ByVal PropertyId As UInteger, ByVal Data, ByVal Param As Integer) As UInteger
+    Public Function SetProperty(ByVal PropertyId As UInteger, ByVal Data As Object, ByVal Param As Integer) As UInteger
         Dim Size As Integer
         Dim Buffer As IntPtr
         Dim DataType As EdsDataType = EDSDKTypes.EdsDataType.kEdsDataType_Unknown
@@ -113,7 +113,7 @@ Public MustInherit Class SDKObject
     ''' <summary>
     ''' Same write with parameter 0.
     ''' </summary>
-    Public Function SetProperty(ByVal PropertyId As UInteger, ByVal Data) As UInteger
+    Public Function SetProperty(ByVal PropertyId As UInteger, ByVal Data As Object) As UInteger
         Return SetProperty(PropertyId, Data, 0)
     End Function
     Public Function HasProperty(ByVal PropertyId As UInteger, Optional ByVal InParam As Integer = Nothing) As Boolean
