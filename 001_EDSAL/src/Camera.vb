@@ -64,6 +64,17 @@ Public Class Camera
     Public Overrides Function ToString() As String
         Return _Description
     End Function
+    ''' <summary>
+    ''' Two Camera objects are equal when they stand for the same device, that is when their port
+    ''' names match, so a camera listed again is found in SDK.Cameras.
+    ''' </summary>
+    Public Overrides Function Equals(ByVal obj As Object) As Boolean
+        Dim Other As Camera = TryCast(obj, Camera)
+        Return Other IsNot Nothing AndAlso Other._PortName = _PortName
+    End Function
+    Public Overrides Function GetHashCode() As Integer
+        Return _PortName.GetHashCode()
+    End Function
 
 #Region "Events"
     Public Event LiveViewImageChanged(ByVal sender As Object, ByVal e As LiveViewImageChangedEventArgs)
@@ -937,7 +948,7 @@ Public Class Camera
                 ' Store needs a target folder. A null or empty TransferFolder throws here before
                 ' any data is transferred.
                 If String.IsNullOrEmpty(TransferFolder) Then Throw New Exception("Transfer disposition is set to 'Store' yet no value given for 'TransferFolder'")
-                ie.File.Transfer(TransferFolder)
+                ie.File.Transfer(IO.Path.Combine(TransferFolder, ie.File.Name))
         End Select
     End Sub
 

@@ -97,7 +97,8 @@ Public MustInherit Class SDKObject
                         If ResultType Is Nothing Then
                             Return "Unknown ResultType in SDK.GetProperty"
                         End If
-                        Value = Marshal.PtrToStructure(Buffer, ResultType)
+                        Buffer = Marshal.AllocHGlobal(Size)
+                        Marshal.StructureToPtr(CTypeDynamic(Data, ResultType), Buffer, False)
                 End Select
                 Value = EDSDK.EdsSetPropertyData(_Pointer, PropertyId, Param, Size, Buffer)
             Catch ex As Exception
