@@ -114,7 +114,7 @@ Public Class SDK : Implements IDisposable
                 ' string.
                 Try
                     Dim FileName As String = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "EDSDK.dll")
-                    If File.Exists(FileName) Then
+                    If IO.File.Exists(FileName) Then
                         Dim VersionInfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(FileName)
                         Instance._EDSDKVersion = String.Format("{0}.{1}.{2}.{3}", VersionInfo.FileMajorPart, VersionInfo.FileMinorPart, VersionInfo.FileBuildPart, VersionInfo.FilePrivatePart)
                         VersionInfo = Nothing
