@@ -17,7 +17,7 @@ Public Class Form1
     ' wide and 2*47 = 94 high.
     Me.MinimumSize = New Size(Me.ButtonPanel.Width + Me.RefreshButton.Width + 2 * Me.RefreshButton.Left, 2 * Me.ButtonPanel.Height)
 
-    Me.PropertyGrid1.PropertySort = PropertySort.NoSort
+    Me.PropertyGrid1.PropertySort = PropertySort.Categorized
 
     ' An unmatched resource name returns Nothing, making Load fail.
     Dim s As System.IO.Stream = Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("EOSInfo.CameraTypeDescriptor.xml")

@@ -45,3 +45,14 @@ Namespace My
         End Property
     End Class
 End Namespace
+
+Namespace My
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()>  _
+    Friend Module MySettingsProperty
+        Friend ReadOnly Property Settings() As Global.EOSInfo.My.MySettings
+            Get
+                Return Global.EOSInfo.My.MySettings.Default
+            End Get
+        End Property
+    End Module
+End Namespace
