@@ -53,7 +53,8 @@ Public MustInherit Class SDKObject
         Dim DataType As EdsDataType = EDSDKTypes.EdsDataType.kEdsDataType_Unknown
         Dim Value = Nothing
         Dim ResultType As Type = Nothing
-        If EDSDK.EdsGetPropertySize(_Pointer, PropertyId, Param, DataType, Size) = 0 Then
+        Value = EDSDK.EdsGetPropertySize(_Pointer, PropertyId, Param, DataType, Size)
+        If Value = 0 Then
             Try
                 Select Case DataType
                     Case EDSDKTypes.EdsDataType.kEdsDataType_String
