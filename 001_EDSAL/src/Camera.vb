@@ -1359,7 +1359,8 @@ Public Class Camera
     <System.ComponentModel.Category("Capture")>
     Public Property ISOSpeed As CameraISOSpeedEnum
         Get
-            Return GetProperty(PropertyIDEnum.ISOSpeed, 0)
+            ' The camera's UInt32 is read as Int32 (its low 32 bits), so 0xFFFFFFFF is Invalid.
+            Return CInt(CLng(GetProperty(PropertyIDEnum.ISOSpeed, 0)) << 32 >> 32)
         End Get
         Set(value As CameraISOSpeedEnum)
             SetProperty(PropertyIDEnum.ISOSpeed, value, 0)
