@@ -638,6 +638,16 @@ Public Class Image
         err = EDSDK.EdsGetPointer(Pointer, dataPointer)
 
         Dim stride As Integer = (frameSize.width * 3 + 3) And -4
+        ' The SDK gives R,G,B and GDI+ keeps B,G,R, so red and blue trade places, as in GetImage3.
+        Dim Length As ULong
+        EDSDK.EdsGetLength(Pointer, Length)
+        For Row As Integer = 0 To CInt(Length) \ stride - 1
+            For Offset As Integer = Row * stride To Row * stride + frameSize.width * 3 - 3 Step 3
+                Dim Red As Byte = Marshal.ReadByte(dataPointer, Offset)
+                Marshal.WriteByte(dataPointer, Offset, Marshal.ReadByte(dataPointer, Offset + 2))
+                Marshal.WriteByte(dataPointer, Offset + 2, Red)
+            Next
+        Next
         Dim Bitt As Bitmap = Nothing
         ' A failed construction returns Nothing instead of throwing, so callers must check the
         ' result.
