@@ -50,20 +50,19 @@ Public Class CameraTests
     <Fact>
     Public Sub WritesOwnerArtistAndCopyrightCutToTheirLength()
         Dim Text As String = String.Concat(Enumerable.Range(0, 70).Select(Function(i) ChrW(65 + i Mod 26)))
+        ' On the sample camera of the README's start command, as it ships.
+        Dim Sample As Camera = Plug("Sample Camera", IO.File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Sample Camera", "properties.txt")))
         Try
-            _Camera.OwnerName = Text
-            _Camera.Artist = Text
-            _Camera.Copyright = "(c) " & Text
-            Assert.Equal(Text.Substring(0, 31), _Camera.GetProperty(PropertyIDEnum.OwnerName))
-            Assert.Equal(Text.Substring(0, 63), _Camera.GetProperty(PropertyIDEnum.Artist))
-            Assert.Equal(("(c) " & Text).Substring(0, 63), _Camera.GetProperty(PropertyIDEnum.Copyright))
-            Assert.Equal(Text.Substring(0, 31), _Camera.OwnerName)
+            Sample.OwnerName = Text
+            Sample.Artist = Text
+            Sample.Copyright = "(c) " & Text
+            Assert.Equal(Text.Substring(0, 31), Sample.GetProperty(PropertyIDEnum.OwnerName))
+            Assert.Equal(Text.Substring(0, 63), Sample.GetProperty(PropertyIDEnum.Artist))
+            Assert.Equal(("(c) " & Text).Substring(0, 63), Sample.GetProperty(PropertyIDEnum.Copyright))
+            Assert.Equal(Text.Substring(0, 31), Sample.OwnerName)
         Finally
-            _Camera.OwnerName = "Test Owner"
-            _Camera.Artist = "Test Artist"
-            _Camera.Copyright = "Test Copyright"
+            Unplug("Sample Camera")
         End Try
-        Assert.Equal("Test Owner", _Camera.GetProperty(PropertyIDEnum.OwnerName))
     End Sub
 
     <Fact>

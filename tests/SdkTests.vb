@@ -107,8 +107,8 @@ Public Module CameraHelpers
     End Function
 
     ''' <summary>Makes the camera folder Name and returns the camera once SDK.Cameras lists it.</summary>
-    Public Function Plug(ByVal Name As String) As Camera
-        MakeCamera(Root, Name)
+    Public Function Plug(ByVal Name As String, Optional ByVal Text As String = Properties) As Camera
+        MakeCamera(Root, Name, Text)
         Assert.True(WaitFor(Function() Find(Name) IsNot Nothing), Name & " was not added")
         Return Find(Name)
     End Function

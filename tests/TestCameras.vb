@@ -49,14 +49,14 @@ Public Module TestCameras
     End Function
 
     ''' <summary>
-    ''' Makes a camera folder: properties.txt, a 40x30 scene.jpg, and card CF holding
-    ''' DCIM/100CANON/IMG_0001.JPG. Returns the folder.
+    ''' Makes a camera folder: properties.txt (Properties unless another text is given), a 40x30
+    ''' scene.jpg, and card CF holding DCIM/100CANON/IMG_0001.JPG. Returns the folder.
     ''' </summary>
-    Public Function MakeCamera(ByVal Parent As String, ByVal Name As String) As String
+    Public Function MakeCamera(ByVal Parent As String, ByVal Name As String, Optional ByVal Text As String = Properties) As String
         Dim Folder As String = Path.Combine(Parent, Name & ".new")
         Dim Card As String = Path.Combine(Folder, "CF", "DCIM", "100CANON")
         Directory.CreateDirectory(Card)
-        File.WriteAllText(Path.Combine(Folder, "properties.txt"), Properties)
+        File.WriteAllText(Path.Combine(Folder, "properties.txt"), Text)
         Using Scene As New Bitmap(40, 30)
             Using g As Graphics = Graphics.FromImage(Scene)
                 g.Clear(Color.FromArgb(200, 40, 20))

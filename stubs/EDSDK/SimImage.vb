@@ -38,7 +38,8 @@ Friend Class SimImage
         End Try
     End Function
 
-    ' Model, Make, DateTimeOriginal (else DateTime), Orientation, Artist, GPS tag n as &H800 + n.
+    ' Model, Make, DateTimeOriginal (else DateTime), Orientation, Artist, LensModel, Flash (fired
+    ' bit), GPS tag n as &H800 + n.
     Private Sub ReadExif(picture As Image)
         Dim items As PropertyItem()
         Try
@@ -56,6 +57,10 @@ Friend Class SimImage
                 Case &H112 : id = &H102
                 Case &H9003 : id = &H6
                 Case &H132 : If hasOriginal Then Continue For Else id = &H6
+                Case &HA434 : id = &H40D
+                Case &H9209
+                    Props(&H412) = PropValue.FromInts(DT.kEdsDataType_UInt32, If(item.Value(0) And 1, 1, 0))
+                    Continue For
                 Case 0 To &H1F : id = &H800 + item.Id
                 Case Else : Continue For
             End Select
