@@ -63,7 +63,7 @@ Public Class CardAndImageTests
             Sub()
                 Assert.Equal(0UI, _Camera.TakePicture())
                 Assert.True(WaitFor(Function() _Completed.Count = 1))
-                Assert.Equal(Scene, _Completed(0).Bytes.Take(Scene.Length))
+                Assert.Equal(Scene, _Completed(0).Bytes)
 
                 _Camera.TransferDisposition = TransferDispositionEnum.Store
                 Assert.Equal(0UI, _Camera.TakePicture())
@@ -120,7 +120,8 @@ Public Class CardAndImageTests
         Dim Shot As EDSAL.File = _Camera.Volumes(0).Folders(0).Folders(0).Files.First(Function(f) f.Name = "IMG_0001.JPG")
 
         Shot.Transfer()
-        Assert.Equal(Original, Shot.Bytes.Take(Original.Length))
+        Assert.Equal(Original, Shot.Bytes)
+        AssertScene(Shot.DownloadThumbnail().GetBitmap())
 
         Dim Target As String = Path.Combine(NewFolder(), "copy.jpg")
         Shot.Transfer(Target)
@@ -139,13 +140,21 @@ Public Class CardAndImageTests
         Assert.Equal(New Date(2024, 5, 1, 10, 30, 0), Photo.Image.DateTime)
         Assert.Equal(EDSAL.Image.OrientationEnum.RotatedRight, Photo.Image.Orientation)
         Assert.Equal("N", Photo.Image.GPS.GPSLatitudeRef)
+        Assert.Equal("Exif Lens", Photo.Image.Lens.Name)
+        Assert.True(Photo.Image.Flash.On)
 
         Dim Info As EDSDKTypes.EdsImageInfo = Photo.Image.GetInfo()
         Assert.Equal({40, 30, 3}, {CInt(Info.width), CInt(Info.height), CInt(Info.numOfComponents)})
-        Dim Pixels As Bitmap = Photo.Image.GetBitmap()
-        Assert.Equal(New Size(40, 30), Pixels.Size)
+        Assert.Equal(40 * 30 * 3, Photo.Image.GetImageData().Length)
+        AssertScene(Photo.Image.GetBitmap())
+        AssertScene(Photo.Image.GetImage())
+    End Sub
+
+    ''' <summary>A picture of the 40x30 test scene, coloured (200, 40, 20).</summary>
+    Private Shared Sub AssertScene(ByVal Picture As Drawing.Image)
+        Assert.Equal(New Size(40, 30), Picture.Size)
         ' Only the first pixel: libgdiplus steps 4 bytes a pixel through a 24-bit bitmap made on memory.
-        Dim First As Color = Pixels.GetPixel(0, 0)
+        Dim First As Color = CType(Picture, Bitmap).GetPixel(0, 0)
         Assert.InRange(First.R, 180, 220)
         Assert.InRange(First.G, 20, 60)
         Assert.InRange(First.B, 0, 40)
@@ -157,7 +166,7 @@ Public Class CardAndImageTests
         Dim Raw As String = Path.Combine(Folder, "IMG_0042.CR2")
         IO.File.Copy(Path.Combine(_Folder, "scene.jpg"), Raw)
 
-        EDSAL.Camera.Convert_RAW_2_TIF(Raw, Path.Combine(Folder, "none.icc"), 0, 0)
+        Assert.True(EDSAL.Camera.Convert_RAW_2_TIF(Raw, Path.Combine(Folder, "none.icc"), 0, 0))
 
         Using Tiff As Drawing.Image = Drawing.Image.FromFile(Path.Combine(Folder, "IMG_0042.tif"))
             Assert.Equal(Imaging.ImageFormat.Tiff, Tiff.RawFormat)
@@ -166,8 +175,8 @@ Public Class CardAndImageTests
     End Sub
 
     ''' <summary>
-    ''' A 40x30 JPEG of one colour with EXIF tags: Make, Model, Orientation 6, DateTimeOriginal
-    ''' and GPSLatitudeRef "N", in an APP1 segment made by hand.
+    ''' A 40x30 JPEG of one colour with EXIF tags: Make, Model, Orientation 6, DateTimeOriginal,
+    ''' Flash fired, LensModel and GPSLatitudeRef "N", in an APP1 segment made by hand.
     ''' </summary>
     Private Shared Function ExifJpeg(ByVal Fill As Color) As Byte()
         Dim Plain As Byte()
@@ -185,7 +194,8 @@ Public Class CardAndImageTests
             {&H112, 3, BitConverter.GetBytes(6US)},
             {&H8769, 4, BitConverter.GetBytes(ExifAt)}, {&H8825, 4, BitConverter.GetBytes(GpsAt)})
         Dim ExifAt0 As Integer = 8 + Ifd0(0, 0).Length
-        Dim ExifIfd As Byte() = Ifd(ExifAt0, {&H9003, 2, Ascii("2024:05:01 10:30:00")})
+        Dim ExifIfd As Byte() = Ifd(ExifAt0, {&H9003, 2, Ascii("2024:05:01 10:30:00")},
+            {&H9209, 3, BitConverter.GetBytes(1US)}, {&HA434, 2, Ascii("Exif Lens")})
         Dim GpsIfd As Byte() = Ifd(ExifAt0 + ExifIfd.Length, {&H0, 1, New Byte() {2, 2, 0, 0}}, {&H1, 2, Ascii("N")})
         Dim Tiff As Byte() = {&H49, &H49, 42, 0, 8, 0, 0, 0}
         Tiff = Tiff.Concat(Ifd0(ExifAt0, ExifAt0 + ExifIfd.Length)).Concat(ExifIfd).Concat(GpsIfd).ToArray()

@@ -1821,6 +1821,7 @@ Public Class Camera
             err = EDSDK.EdsSetPropertyData(localimage, &H301UI, 0, 8, sqe)
             err = EDSDK.EdsCreateFileStream(tifName, 1, 1, localoutstream)
             err = EDSDK.EdsSaveImage(localimage, EDSDKTypes.EdsTargetImageType.kEdsTargetImageType_TIFF, localoptions, localoutstream)
+            Return err = EDSDKTypes.EdsError.EDS_ERR_OK
         Catch ex As Exception
             MsgBox(ex.Message)
         Finally

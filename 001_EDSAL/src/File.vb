@@ -152,6 +152,7 @@ Public Class File
         Try
             EDSDK.EdsCreateMemoryStream(0, thumbnailStream)
             EDSDK.EdsDownloadThumbnail(_Pointer, thumbnailStream)
+            myImage = New Image(thumbnailStream, Me)
         Finally
             If thumbnailStream <> IntPtr.Zero Then
                 EDSDK.EdsRelease(thumbnailStream)
@@ -185,9 +186,8 @@ Public Class File
             If _Stream <> IntPtr.Zero Then
                 EDSDK.EdsGetPosition(_Stream, p0)
                 EDSDK.EdsGetLength(_Stream, l)
-                ' ReDim takes the upper bound, so a 1000-byte stream gives 1001 elements; the copy
-                ' fills the first 1000.
-                ReDim ByteArray(l)
+                ' ReDim takes the upper bound, so a 1000-byte stream gives elements 0 to 999.
+                ReDim ByteArray(l - 1)
                 P = IntPtr.Zero
                 EDSDK.EdsGetPointer(_Stream, P)
                 Marshal.Copy(P, ByteArray, 0, l)

@@ -544,13 +544,11 @@ Public Class Image
     End Function
 
     ''' <summary>
-    ''' FromStream needs the stream to stay open while the returned image is used; disposing it here
-    ''' would break later access to the image.
+    ''' GetImageData gives raw R,G,B samples, not an encoded file, so the picture is built by
+    ''' GetBitmap from the same samples.
     ''' </summary>
     Public Function GetImage(Optional ByVal ImagePart As ImagePartEnum = ImagePartEnum.Thumbnail) As System.Drawing.Image
-        Dim mstream As New MemoryStream(GetImageData(ImagePart))
-        mstream.Position = 0
-        Return Drawing.Image.FromStream(mstream, False, False)
+        Return GetBitmap(ImagePart)
     End Function
 
     ''' <summary>
@@ -580,8 +578,7 @@ Public Class Image
             Pointer,
             Size
         )
-        ' ReDim gives Size + 1 bytes; only the first Size are filled.
-        ReDim ByteArray(Size)
+        ReDim ByteArray(Size - 1)
         Dim DataPointer As IntPtr = IntPtr.Zero
         Err = EDSDK.EdsGetPointer(
             Pointer,
