@@ -58,41 +58,35 @@ Public Class EOSInfoTests
             Return Showing()
         End Function
 
-        ''' <summary>The grid's categories, each as "Category: Label=Value, ...".</summary>
-        Public Function Layout() As String()
+        ''' <summary>The grid's rows, one flat list.</summary>
+        Private Function Rows() As IEnumerable(Of GridItem)
             Dim Root As GridItem = _Form.PropertyGrid1.SelectedGridItem
             Do While Root.Parent IsNot Nothing
                 Root = Root.Parent
             Loop
-            Return Root.GridItems.Cast(Of GridItem).Select(
-                Function(Category) Category.Label.Replace(ChrW(&H200B), "") & ": " &
-                    String.Join(", ", Category.GridItems.Cast(Of GridItem).Select(Function(Item) Item.Label & "=" & Convert.ToString(Item.Value)))).ToArray()
+            Return Root.GridItems.Cast(Of GridItem)
+        End Function
+
+        ''' <summary>The grid's rows, each as "Label=Value".</summary>
+        Public Function Layout() As String()
+            Return Rows().Select(Function(Item) Item.Label & "=" & Convert.ToString(Item.Value)).ToArray()
         End Function
 
         ''' <summary>Sets a property as the grid does when it is edited.</summary>
         Public Sub Edit(ByVal Label As String, ByVal Value As Object)
-            Dim Item As GridItem = _Form.PropertyGrid1.SelectedGridItem
-            Do While Item.Parent IsNot Nothing
-                Item = Item.Parent
-            Loop
-            For Each Category As GridItem In Item.GridItems
-                For Each Entry As GridItem In Category.GridItems
-                    If Entry.Label = Label Then Entry.PropertyDescriptor.SetValue(_Form.PropertyGrid1.SelectedObject, Value)
-                Next
-            Next
+            Rows().First(Function(Item) Item.Label = Label).PropertyDescriptor.SetValue(_Form.PropertyGrid1.SelectedObject, Value)
         End Sub
 
         Public Function CameraValue(ByVal Id As PropertyIDEnum) As Object
             Return SDK.Cameras(0).GetProperty(Id)
         End Function
 
-        Public Sub ClearGrid()
-            _Form.PropertyGrid1.SelectedObject = Nothing
-        End Sub
-
-        Public Sub ClickRefresh()
+        ''' <summary>Clicks Refresh; returns the times the grid was invalidated, to be painted with the values read then.</summary>
+        Public Function ClickRefresh() As Integer
+            _Invalidated = 0
             _Form.RefreshButton.PerformClick()
-        End Sub
+            Return _Invalidated
+        End Function
 
         ''' <summary>Times the grid was invalidated while Change ran, waiting for its events.</summary>
         Public Function InvalidationsDuring(ByVal Folder As String, ByVal Key As String, ByVal Line As String) As Integer
@@ -129,13 +123,12 @@ Public Class EOSInfoTests
         Assert.Null(Window.Open())
         Assert.Equal("Test Camera", Window.Showing())
         Dim Layout As String() = Window.Layout()
-        Assert.Equal({"Information", "Power", "Capture", "Storage", "Status"}, Layout.Select(Function(c) c.Substring(0, c.IndexOf(":"))))
-        For Each Shown As String In {"Name=Test Camera", "BodyID=4242", "OwnerName=Test Owner", "DateTime=", "FirmwareVersion=2.0.1", "ShutterCounter=100"}
-            Assert.Contains(Shown, Layout(0))
+        ' The 21 properties that CameraTypeDescriptor.xml names, without category rows.
+        Assert.Equal(21, Layout.Length)
+        For Each Shown As String In {"Name=Test Camera", "BodyID=4242", "OwnerName=Test Owner", "FirmwareVersion=2.0.1", "ShutterCounter=100",
+                                     "Battery.Level=75", "Battery.Quality=2", "OnACAdapter=False", "ISO=100", "DriveMode=SingleFrame", "Initialized=True"}
+            Assert.Contains(Shown, Layout)
         Next
-        Assert.Equal("Power: Battery.Level=75, Battery.Quality=2, OnACAdapter=False", Layout(1))
-        Assert.Contains("ISO=100", Layout(2))
-        Assert.Equal(6, Layout(0).Split(","c).Length)
         Window.Close()
     End Sub
 
@@ -161,13 +154,15 @@ Public Class EOSInfoTests
     End Sub
 
     <Fact>
-    Public Sub RefreshRereadsTheCameras()
-        Dim Window As Window = Isolated.Create(Of Window)(CameraFolder())
+    Public Sub RefreshRereadsTheShownCamerasValues()
+        Dim Folder As String = CameraFolder()
+        Dim Window As Window = Isolated.Create(Of Window)(Folder)
         Window.Open()
-        Window.ClearGrid()
-        Assert.Equal("(nothing)", Window.Showing())
-        Window.ClickRefresh()
-        Assert.Equal("Test Camera", Window.Showing())
+        ' ISO turned on the camera raises no ShutterCounter event, so only Refresh shows it.
+        TestCameras.EditProperty(Path.Combine(Folder, "Camera A"), "0x402", "0x402 UInt32 0x60")
+        Assert.True(TestCameras.WaitFor(Function() CUInt(Window.CameraValue(PropertyIDEnum.ISOSpeed)) = &H60UI))
+        Assert.NotEqual(0, Window.ClickRefresh())
+        Assert.Contains("ISO=800", Window.Layout())
         Window.Close()
     End Sub
 
@@ -192,7 +187,7 @@ Public Class EOSInfoTests
         Dim Camera As String = Path.Combine(Folder, "Camera A")
         Assert.Equal(0, Window.InvalidationsDuring(Camera, "0x8", "0x8 UInt32 70"))
         Assert.NotEqual(0, Window.InvalidationsDuring(Camera, "0x422", "0x422 UInt32 101"))
-        Assert.Contains("ShutterCounter=101", Window.Layout()(0))
+        Assert.Contains("ShutterCounter=101", Window.Layout())
         Window.Close()
     End Sub
 

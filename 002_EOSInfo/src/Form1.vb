@@ -17,7 +17,7 @@ Public Class Form1
     ' wide and 2*47 = 94 high.
     Me.MinimumSize = New Size(Me.ButtonPanel.Width + Me.RefreshButton.Width + 2 * Me.RefreshButton.Left, 2 * Me.ButtonPanel.Height)
 
-    Me.PropertyGrid1.PropertySort = PropertySort.Categorized
+    Me.PropertyGrid1.PropertySort = PropertySort.NoSort
 
     ' An unmatched resource name returns Nothing, making Load fail.
     Dim s As System.IO.Stream = Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("EOSInfo.CameraTypeDescriptor.xml")
@@ -85,6 +85,8 @@ Public Class Form1
 
   Private Sub RefreshButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RefreshButton.Click
     InitializeCamera()
+    ' Mono's grid neither re-reads nor repaints when given the camera it already shows.
+    PropertyGrid1.Refresh()
   End Sub
 
   Private Sub _Camera_ShutterCounterChanged() Handles _Camera.ShutterCounterChanged
