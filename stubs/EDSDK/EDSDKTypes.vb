@@ -63,6 +63,7 @@ Public NotInheritable Class EDSDKTypes
         kEdsDataType_Time = 23
         kEdsDataType_Int32_Array = 33
         kEdsDataType_UInt32_Array = 36
+        kEdsDataType_Rational_Array = 37
     End Enum
 
     Public Enum EdsFileCreateDisposition As UInteger

@@ -39,7 +39,8 @@ Friend Class SimImage
     End Function
 
     ' Model, Make, DateTimeOriginal (else DateTime), Orientation, Artist, LensModel, Flash (fired
-    ' bit), GPS tag n as &H800 + n.
+    ' and red-eye bits), ISOSpeedRatings, ExposureTime, ExposureBiasValue, FocalLength (with
+    ' LensSpecification's ends), GPS tag n as &H800 + n.
     Private Sub ReadExif(picture As Image)
         Dim items As PropertyItem()
         Try
@@ -58,8 +59,19 @@ Friend Class SimImage
                 Case &H9003 : id = &H6
                 Case &H132 : If hasOriginal Then Continue For Else id = &H6
                 Case &HA434 : id = &H40D
+                Case &H8827 : id = &H402
+                Case &H829A : id = &H406
+                Case &H9204 : id = &H407
                 Case &H9209
                     Props(&H412) = PropValue.FromInts(DT.kEdsDataType_UInt32, If(item.Value(0) And 1, 1, 0))
+                    Props(&H413) = PropValue.FromInts(DT.kEdsDataType_UInt32, If(item.Value(0) And &H40, 1, 0))
+                    Continue For
+                Case &H920A
+                    ' Three rationals: the focal length, then the lens's shortest and longest (else
+                    ' the focal length twice).
+                    Dim spec As PropertyItem = items.FirstOrDefault(Function(i) i.Id = &HA432)
+                    Dim ends As Byte() = If(spec IsNot Nothing AndAlso spec.Value.Length >= 16, spec.Value.Take(16), item.Value.Take(8).Concat(item.Value.Take(8))).ToArray()
+                    Props(&H409) = New PropValue(DT.kEdsDataType_Rational_Array, item.Value.Take(8).Concat(ends).ToArray())
                     Continue For
                 Case 0 To &H1F : id = &H800 + item.Id
                 Case Else : Continue For
