@@ -142,6 +142,13 @@ Public Class CardAndImageTests
         Assert.Equal("N", Photo.Image.GPS.GPSLatitudeRef)
         Assert.Equal("Exif Lens", Photo.Image.Lens.Name)
         Assert.True(Photo.Image.Flash.On)
+        Assert.False(Photo.Image.Flash.RedEye)
+        Dim Lens As EDSAL.Lens = Photo.Image.Lens
+        Assert.Equal({50UI, 24UI, 70UI}, {Lens.FocalLength, Lens.FocalLengthWide, Lens.FocalLengthTele})
+        Assert.False(Lens.Prime)
+        Assert.Equal(400, Photo.Image.ISO)
+        Assert.Equal(0.004, Photo.Image.ShutterSpeed, 6)
+        Assert.Equal(-1 / 3, Photo.Image.ExposureCompensation, 6)
 
         Dim Info As EDSDKTypes.EdsImageInfo = Photo.Image.GetInfo()
         Assert.Equal({40, 30, 3}, {CInt(Info.width), CInt(Info.height), CInt(Info.numOfComponents)})
@@ -175,8 +182,9 @@ Public Class CardAndImageTests
     End Sub
 
     ''' <summary>
-    ''' A 40x30 JPEG of one colour with EXIF tags: Make, Model, Orientation 6, DateTimeOriginal,
-    ''' Flash fired, LensModel and GPSLatitudeRef "N", in an APP1 segment made by hand.
+    ''' A 40x30 JPEG of one colour with EXIF tags: Make, Model, Orientation 6, ExposureTime 1/250,
+    ''' ISO 400, DateTimeOriginal, ExposureBiasValue -1/3, Flash fired (no red-eye), FocalLength 50,
+    ''' LensSpecification 24-70, LensModel and GPSLatitudeRef "N", in an APP1 segment made by hand.
     ''' </summary>
     Private Shared Function ExifJpeg(ByVal Fill As Color) As Byte()
         Dim Plain As Byte()
@@ -188,14 +196,17 @@ Public Class CardAndImageTests
             Plain = Stream.ToArray()
         End Using
         Dim Ascii = Function(Text As String) Encoding.ASCII.GetBytes(Text & ChrW(0))
+        Dim Rationals = Function(Values As Integer()) Values.SelectMany(Function(v) BitConverter.GetBytes(v)).ToArray()
         ' IFD0 at 8; the Exif and GPS IFDs follow it, so their offsets need IFD0's length first.
         Dim Ifd0 = Function(ExifAt As Integer, GpsAt As Integer) Ifd(8,
             {&H10F, 2, Ascii("Exif Maker")}, {&H110, 2, Ascii("Exif Cam")},
             {&H112, 3, BitConverter.GetBytes(6US)},
             {&H8769, 4, BitConverter.GetBytes(ExifAt)}, {&H8825, 4, BitConverter.GetBytes(GpsAt)})
         Dim ExifAt0 As Integer = 8 + Ifd0(0, 0).Length
-        Dim ExifIfd As Byte() = Ifd(ExifAt0, {&H9003, 2, Ascii("2024:05:01 10:30:00")},
-            {&H9209, 3, BitConverter.GetBytes(1US)}, {&HA434, 2, Ascii("Exif Lens")})
+        Dim ExifIfd As Byte() = Ifd(ExifAt0, {&H829A, 5, Rationals({1, 250})}, {&H8827, 3, BitConverter.GetBytes(400US)},
+            {&H9003, 2, Ascii("2024:05:01 10:30:00")}, {&H9204, 10, Rationals({-1, 3})},
+            {&H9209, 3, BitConverter.GetBytes(1US)}, {&H920A, 5, Rationals({50, 1})},
+            {&HA432, 5, Rationals({24, 1, 70, 1, 4, 1, 4, 1})}, {&HA434, 2, Ascii("Exif Lens")})
         Dim GpsIfd As Byte() = Ifd(ExifAt0 + ExifIfd.Length, {&H0, 1, New Byte() {2, 2, 0, 0}}, {&H1, 2, Ascii("N")})
         Dim Tiff As Byte() = {&H49, &H49, 42, 0, 8, 0, 0, 0}
         Tiff = Tiff.Concat(Ifd0(ExifAt0, ExifAt0 + ExifIfd.Length)).Concat(ExifIfd).Concat(GpsIfd).ToArray()
@@ -213,7 +224,7 @@ Public Class CardAndImageTests
             Writer.Write(CUShort(Entries.Length))
             For Each Entry As Object() In Entries
                 Dim Value As Byte() = CType(Entry(2), Byte())
-                Dim Width As Integer = {1, 1, 1, 2, 4}(CInt(Entry(1)))
+                Dim Width As Integer = {1, 1, 1, 2, 4, 8, 1, 1, 1, 4, 8}(CInt(Entry(1)))
                 Writer.Write(CUShort(Entry(0)))
                 Writer.Write(CUShort(Entry(1)))
                 Writer.Write(Value.Length \ Width)

@@ -28,7 +28,7 @@ Public Class Flash
 
     Public Overridable ReadOnly Property RedEye() As Boolean
         Get
-            Return (CUInt(_Image.GetProperty(PropertyIDEnum.FlashOn, 0)) = 1)
+            Return (CUInt(_Image.GetProperty(PropertyIDEnum.RedEye, 0)) = 1)
         End Get
     End Property
 

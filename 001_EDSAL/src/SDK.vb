@@ -511,6 +511,17 @@ Public Class SDK : Implements IDisposable
                             ' This uses floating-point division: 1/250 gives 0.004, and a zero
                             ' denominator gives Infinity or NaN instead of throwing.
                             Value = rat.numerator / rat.denominator
+                        Case EDSDKTypes.EdsDataType.kEdsDataType_Rational_Array
+                            ResultType = GetType(Double())
+                            ' Each rational is 8 bytes, so 24 bytes gives 3 Double values, each
+                            ' divided as the single Rational above.
+                            Dim Items As Integer = CInt(Size / 8)
+                            Dim Rationals As Double() = New Double(Items - 1) {}
+                            For i As Integer = 0 To Items - 1
+                                Dim rat As EDSDKTypes.EdsRational = DirectCast(Marshal.PtrToStructure(IntPtr.Add(Result, i * 8), GetType(EDSDKTypes.EdsRational)), EDSDKTypes.EdsRational)
+                                Rationals(i) = rat.numerator / rat.denominator
+                            Next
+                            Value = Rationals
                         Case Else
                             Select Case DataType
                                 Case EDSDKTypes.EdsDataType.kEdsDataType_Int32
