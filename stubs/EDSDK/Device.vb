@@ -263,7 +263,9 @@ Friend NotInheritable Class Device
             generation = _Generation
         End SyncLock
         Poll(False)
-        Dim worker As New Thread(Sub() Run(generation))
+        ' A windowed caller gets its events through its thread's message loop, as from the driver.
+        Dim context As SynchronizationContext = TryCast(SynchronizationContext.Current, Windows.Forms.WindowsFormsSynchronizationContext)
+        Dim worker As New Thread(Sub() Run(generation, context))
         worker.IsBackground = True
         worker.Name = "EDSDK stand-in"
         worker.Start()
@@ -299,8 +301,8 @@ Friend NotInheritable Class Device
         End SyncLock
     End Function
 
-    ''' <summary>Delivers queued events in order; polls the camera folders every 150 ms.</summary>
-    Private Shared Sub Run(generation As Integer)
+    ''' <summary>Delivers queued events in order, through context when there is one; polls the camera folders every 150 ms.</summary>
+    Private Shared Sub Run(generation As Integer, context As SynchronizationContext)
         Dim nextPoll As Integer = Environment.TickCount + 150
         Do
             Dim work As Action = Nothing
@@ -310,7 +312,11 @@ Friend NotInheritable Class Device
                 If _Queue.Count > 0 Then work = _Queue.Dequeue()
             End SyncLock
             Try
-                If work IsNot Nothing Then work()
+                If work IsNot Nothing AndAlso context IsNot Nothing Then
+                    context.Send(Sub(state) work(), Nothing)
+                ElseIf work IsNot Nothing Then
+                    work()
+                End If
                 If Environment.TickCount - nextPoll >= 0 Then
                     nextPoll = Environment.TickCount + 150
                     Poll(True)
