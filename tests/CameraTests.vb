@@ -211,7 +211,7 @@ Public Class CameraTests
         Dim ShutDown As Boolean = False
         AddHandler Other.Shutdown, Sub(s, e) ShutDown = e.Camera Is Other
         Unplug("Camera B")
-        Assert.True(ShutDown)
+        Assert.True(WaitFor(Function() ShutDown))
     End Sub
 
     <Fact>

@@ -18,6 +18,12 @@ Public Class EOSInfoTests
         Private _Form As EOSInfo.Form1
         Private _Invalidated As Integer
 
+        ''' <summary>Starts the SDK as Form1's Load does: on the window's thread, with its message loop.</summary>
+        Public Overrides Sub StartSdk(ByVal Cameras As String)
+            Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
+            MyBase.StartSdk(Cameras)
+        End Sub
+
         ''' <summary>Shows Form1. When the start failed, closes the error dialog and returns what it showed.</summary>
         Public Function Open() As String()
             Dim Shown As String() = Nothing

@@ -76,7 +76,9 @@ Public Module TestCameras
         For i As Integer = 0 To Lines.Length - 1
             If Lines(i).StartsWith(Key & " ") Then Lines(i) = Line
         Next
-        File.WriteAllLines(FileName, Lines)
+        ' Written beside and moved in whole, so the stand-in never reads a half-written file.
+        File.WriteAllLines(FileName & ".new", Lines)
+        File.Replace(FileName & ".new", FileName, Nothing)
     End Sub
 
     ''' <summary>Pumps the message queue until Condition holds; False after Seconds.</summary>
@@ -106,7 +108,7 @@ Public MustInherit Class Isolated
         Return Part
     End Function
 
-    Public Sub StartSdk(ByVal Cameras As String)
+    Public Overridable Sub StartSdk(ByVal Cameras As String)
         Dim Before As String = Environment.GetEnvironmentVariable("EDSDK_CAMERAS")
         Environment.SetEnvironmentVariable("EDSDK_CAMERAS", Cameras)
         Try
