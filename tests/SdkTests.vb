@@ -40,7 +40,8 @@ Public Class SdkTests
         Try
             Dim Folder As String = MakeCamera(Root, "Camera B")
             Try
-                Assert.True(WaitFor(Function() Find("Camera B") IsNot Nothing))
+                ' SDK.Cameras lists a camera just before CameraAdded is raised for it: wait for both.
+                Assert.True(WaitFor(Function() Find("Camera B") IsNot Nothing AndAlso Added.Count > 0))
                 ' Camera A is listed again by the driver, but must not be added a second time.
                 Assert.Equal(2, SDK.Cameras.Count)
                 Assert.Equal({"Camera B"}, Added.Select(Function(c) c.ToString()))
