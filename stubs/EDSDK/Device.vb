@@ -312,10 +312,8 @@ Friend NotInheritable Class Device
                 If _Queue.Count > 0 Then work = _Queue.Dequeue()
             End SyncLock
             Try
-                If work IsNot Nothing AndAlso context IsNot Nothing Then
-                    context.Send(Sub(state) work(), Nothing)
-                ElseIf work IsNot Nothing Then
-                    work()
+                If work IsNot Nothing Then
+                    If context Is Nothing Then work() Else context.Send(Sub(state) work(), Nothing)
                 End If
                 If Environment.TickCount - nextPoll >= 0 Then
                     nextPoll = Environment.TickCount + 150
