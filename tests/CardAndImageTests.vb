@@ -157,6 +157,24 @@ Public Class CardAndImageTests
         AssertScene(Photo.Image.GetImage())
     End Sub
 
+    <Fact>
+    Public Sub ReadsThePixelsOfAPhotoWhoseRowsArePadded()
+        Dim FileName As String = Path.Combine(NewFolder(), "photo.png")
+        Using Picture As New Bitmap(41, 30)
+            Using g As Graphics = Graphics.FromImage(Picture)
+                g.Clear(Color.FromArgb(200, 40, 20))
+            End Using
+            Picture.Save(FileName, Imaging.ImageFormat.Png)
+        End Using
+        Dim Photo As New EDSAL.File(FileName)
+        For Each Picture As Bitmap In {Photo.Image.GetImage3(), Photo.Image.GetImage9(EDSDKTypes.EdsImageSource.kEdsImageSrc_FullView)}
+            Assert.Equal(New Size(41, 30), Picture.Size)
+            For Each Row As Integer In {0, 1, 29}
+                Assert.Equal(Color.FromArgb(200, 40, 20).ToArgb(), Picture.GetPixel(0, Row).ToArgb())
+            Next
+        Next
+    End Sub
+
     ''' <summary>A picture of the 40x30 test scene, coloured (200, 40, 20).</summary>
     Private Shared Sub AssertScene(ByVal Picture As Drawing.Image)
         Assert.Equal(New Size(40, 30), Picture.Size)

@@ -424,9 +424,12 @@ Public Class Image
         )
 
         ' The stream is released before loading. Image.FromFile keeps the temp file locked until
-        ' the returned image is disposed.
+        ' the loaded image is disposed, so the picture is copied and the temp file deleted.
         EDSDK.EdsRelease(JPEG)
-        Return Drawing.Image.FromFile(Context)
+        Using Saved As Drawing.Image = Drawing.Image.FromFile(Context)
+            GetImage2 = New Bitmap(Saved)
+        End Using
+        IO.File.Delete(Context)
     End Function
 
     Public Function GetImage3() As System.Drawing.Image
@@ -443,12 +446,17 @@ Public Class Image
             Image
         )
         mSize = Image.effectiveRect.size
+        ' Rounds the row length up to a multiple of 4, as the SDK writes each row and GDI+
+        ' requires: width 5 gives 15 bytes, stored as 16.
+        Dim stride As Integer = (mSize.width * 3 + 3) And -4
         ' One byte per component: a 3-component 6000 x 4000 image needs 72,000,000 bytes.
-        mLength = Image.numOfComponents * mSize.height * mSize.width
+        mLength = stride * mSize.height
         ImageType = EdsTargetImageType.kEdsTargetImageType_RGB
 
-        ' New Byte(n) takes the upper bound n, so the array is one byte longer than mLength.
+        ' New Byte(n) takes the upper bound n, so the array is one byte longer than mLength. It
+        ' stays pinned while the SDK writes into it and the bitmap reads it.
         Dim ByteArray() As Byte = New Byte(mLength) {}
+        Dim Pin As GCHandle = GCHandle.Alloc(ByteArray, GCHandleType.Pinned)
         mStream = IntPtr.Zero
 
         Err = EDSDK.EdsCreateMemoryStreamFromPointer(ByteArray, mLength, mStream)
@@ -467,22 +475,25 @@ Public Class Image
 
         Dim TC As Integer
         Dim Sel0 As Byte
-        ' Swaps the first and third byte of every 3-byte pixel, because GDI+ Format24bppRgb stores
-        ' blue first in memory: bytes 10,20,30 become 30,20,10.
-        For TC = 0 To mLength - 1 Step 3
-            Sel0 = ByteArray(TC)
-            ByteArray(TC) = ByteArray(TC + 2)
-            ByteArray(TC + 2) = Sel0
+        ' Swaps the first and third byte of every 3-byte pixel of each row, because GDI+
+        ' Format24bppRgb stores blue first in memory: bytes 10,20,30 become 30,20,10.
+        For Row As Integer = 0 To mSize.height - 1
+            For TC = Row * stride To Row * stride + mSize.width * 3 - 3 Step 3
+                Sel0 = ByteArray(TC)
+                ByteArray(TC) = ByteArray(TC + 2)
+                ByteArray(TC + 2) = Sel0
+            Next
         Next
         Dim dataPointer As New IntPtr
         Err = EDSDK.EdsGetPointer(mStream, dataPointer)
 
-        ' Rounds the row length up to a multiple of 4, as GDI+ requires: width 5 gives 15 bytes,
-        ' stored as 16.
-        Dim stride As Integer = (mSize.width * 3 + 3) And -4
         ' This Bitmap constructor uses the memory at dataPointer in place without copying, so the
-        ' stream must outlive the bitmap.
-        Return New Bitmap(mSize.width, mSize.height, stride, PixelFormat.Format24bppRgb, dataPointer)
+        ' returned bitmap is a copy, and the stream and the array can go.
+        Using Frame As New Bitmap(mSize.width, mSize.height, stride, PixelFormat.Format24bppRgb, dataPointer)
+            GetImage3 = Frame.Clone(New Rectangle(0, 0, mSize.width, mSize.height), PixelFormat.Format24bppRgb)
+        End Using
+        EDSDK.EdsRelease(mStream)
+        Pin.Free()
     End Function
 
     Public Function GetImage4() As System.Drawing.Image
@@ -499,11 +510,14 @@ Public Class Image
             Image
         )
         mSize = Image.effectiveRect.size
+        ' Each row rounded up to a multiple of 4 bytes, as in GetImage3.
+        Dim stride As Integer = (mSize.width * 6 + 3) And -4
         ' Two bytes per component for RGB16: 3 components at 6000 x 4000 need 144,000,000 bytes.
-        mLength = Image.numOfComponents * mSize.height * mSize.width * 2
+        mLength = stride * mSize.height
         ImageType = EdsTargetImageType.kEdsTargetImageType_RGB16
 
         Dim ByteArray() As Byte = New Byte(mLength) {}
+        Dim Pin As GCHandle = GCHandle.Alloc(ByteArray, GCHandleType.Pinned)
         mStream = IntPtr.Zero
 
         Err = EDSDK.EdsCreateMemoryStreamFromPointer(ByteArray, mLength, mStream)
@@ -524,21 +538,26 @@ Public Class Image
         Dim Sel1, Sel0 As Byte
         ' The same channel reorder for 16-bit samples: the 2-byte first and third channels of each
         ' 6-byte pixel trade places, since Format48bppRgb also stores blue first.
-        For TC = 0 To mLength - 1 Step 6
-            Sel0 = ByteArray(TC)
-            Sel1 = ByteArray(TC + 1)
-            ByteArray(TC) = ByteArray(TC + 4)
-            ByteArray(TC + 1) = ByteArray(TC + 5)
-            ByteArray(TC + 4) = Sel0
-            ByteArray(TC + 5) = Sel1
+        For Row As Integer = 0 To mSize.height - 1
+            For TC = Row * stride To Row * stride + mSize.width * 6 - 6 Step 6
+                Sel0 = ByteArray(TC)
+                Sel1 = ByteArray(TC + 1)
+                ByteArray(TC) = ByteArray(TC + 4)
+                ByteArray(TC + 1) = ByteArray(TC + 5)
+                ByteArray(TC + 4) = Sel0
+                ByteArray(TC + 5) = Sel1
+            Next
         Next
         Dim dataPointer As New IntPtr
         Err = EDSDK.EdsGetPointer(mStream, dataPointer)
 
-        Dim stride As Integer = (mSize.width * 6 + 6) And -7
-
-        Dim bit As Bitmap = New Bitmap(mSize.width, mSize.height, stride, PixelFormat.Format48bppRgb, dataPointer)
-        bit.Save("C:\bogus.bmp")
+        Dim bit As Bitmap
+        Using Frame As New Bitmap(mSize.width, mSize.height, stride, PixelFormat.Format48bppRgb, dataPointer)
+            bit = Frame.Clone(New Rectangle(0, 0, mSize.width, mSize.height), PixelFormat.Format48bppRgb)
+        End Using
+        EDSDK.EdsRelease(mStream)
+        Pin.Free()
+        bit.Save(IO.Path.Combine(IO.Path.GetTempPath(), "bogus.bmp"))
         Return bit
 
     End Function
@@ -585,6 +604,7 @@ Public Class Image
             DataPointer
         )
         Marshal.Copy(DataPointer, ByteArray, 0, Size)
+        EDSDK.EdsRelease(Pointer)
         Return ByteArray
     End Function
 
@@ -649,12 +669,15 @@ Public Class Image
         ' A failed construction returns Nothing instead of throwing, so callers must check the
         ' result.
         Try
-            ' As in GetImage3, the bitmap uses the stream's memory in place, so the stream behind
-            ' dataPointer must stay alive as long as the bitmap.
-            Bitt = New Bitmap(frameSize.width, frameSize.height, stride, PixelFormat.Format24bppRgb, dataPointer)
+            ' As in GetImage3, a bitmap over the stream's memory uses it in place, so the returned
+            ' bitmap is a copy and the stream is released.
+            Using Frame As New Bitmap(frameSize.width, frameSize.height, stride, PixelFormat.Format24bppRgb, dataPointer)
+                Bitt = Frame.Clone(New Rectangle(0, 0, frameSize.width, frameSize.height), PixelFormat.Format24bppRgb)
+            End Using
         Catch ex As Exception
 
         End Try
+        EDSDK.EdsRelease(Pointer)
         Return Bitt
     End Function
 
@@ -673,11 +696,13 @@ Public Class Image
         )
 
         mSize = Image.effectiveRect.size
-        mLength = Image.numOfComponents * mSize.height * mSize.width
+        Dim stride As Integer = (mSize.width * 3 + 3) And -4                                   ' Calculate the stride width. "*3" because RGB has three bytes.
+        mLength = stride * mSize.height
 
         mImageType = EdsTargetImageType.kEdsTargetImageType_RGB
 
         Dim byter() As Byte = New Byte(mLength) {}
+        Dim Pin As GCHandle = GCHandle.Alloc(byter, GCHandleType.Pinned)                        ' Pinned while the SDK writes it and the bitmap reads it.
         mStream = IntPtr.Zero
 
         Err = EDSDK.EdsCreateMemoryStreamFromPointer(byter, mLength, mStream)
@@ -697,16 +722,21 @@ Public Class Image
         Dim TC As Integer
         Dim log0 As Byte
 
-        For TC = 0 To mLength - 1 Step 3
-            log0 = byter(TC)
-            byter(TC) = byter(TC + 2)
-            byter(TC + 2) = log0
+        For Row As Integer = 0 To mSize.height - 1
+            For TC = Row * stride To Row * stride + mSize.width * 3 - 3 Step 3
+                log0 = byter(TC)
+                byter(TC) = byter(TC + 2)
+                byter(TC + 2) = log0
+            Next
         Next
         Dim dataPointer As New IntPtr                                                          ' Declare a new pointer.
         Err = EDSDK.EdsGetPointer(mStream, dataPointer)
 
-        Dim stride As Integer = (mSize.width * 3 + 3) And -4                                   ' Calculate the stride width. "*3" because RGB has three bytes.
-        Return New Bitmap(mSize.width, mSize.height, stride, PixelFormat.Format24bppRgb, dataPointer)
+        Using Frame As New Bitmap(mSize.width, mSize.height, stride, PixelFormat.Format24bppRgb, dataPointer)
+            GetImage9 = Frame.Clone(New Rectangle(0, 0, mSize.width, mSize.height), PixelFormat.Format24bppRgb)
+        End Using                                                                              ' A copy, so the stream and the array can go.
+        EDSDK.EdsRelease(mStream)
+        Pin.Free()
 
 
     End Function
