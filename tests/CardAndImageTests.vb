@@ -127,6 +127,20 @@ Public Class CardAndImageTests
         Shot.Transfer(Target)
         Assert.Equal(Target, Shot.Path)
         Assert.Equal(Original, ReadShared(Target))
+
+        ' A second transfer lets go of the first file, and so does a failed one of its own.
+        Dim Second As String = Path.Combine(NewFolder(), "copy.jpg")
+        Shot.Transfer(Second)
+        IO.File.Open(Target, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose()
+        Dim Card As String = Path.Combine(_Folder, "CF", "DCIM", "100CANON", "IMG_0001.JPG")
+        IO.File.Move(Card, Card & ".away")
+        Try
+            Assert.Throws(Of Exception)(Sub() Shot.Transfer(Target))
+            IO.File.Open(Target, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose()
+            Assert.Throws(Of Exception)(Function() Shot.DownloadThumbnail())
+        Finally
+            IO.File.Move(Card & ".away", Card)
+        End Try
     End Sub
 
     <Fact>

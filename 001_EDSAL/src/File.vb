@@ -109,9 +109,12 @@ Public Class File
 
     ''' <summary>
     ''' An empty Target downloads into a memory stream; any other value creates or overwrites that
-    ''' file. Passing Nothing explicitly throws at Target.Length.
+    ''' file. Passing Nothing explicitly throws at Target.Length. The stream of an earlier transfer
+    ''' is released first, and a failed download releases its own stream.
     ''' </summary>
     Public Sub Transfer(Optional ByVal Target As String = "")
+        If _Stream <> IntPtr.Zero Then EDSDK.EdsRelease(_Stream)
+        _Stream = IntPtr.Zero
         If Target.Length = 0 Then
             SDK.ThrowOnError(
                 EDSDK.EdsCreateMemoryStream(0, _Stream))
@@ -139,6 +142,10 @@ Public Class File
             ' After a memory download Path becomes the empty string.
             EDSDK.EdsDownloadComplete(_Pointer)
             _Path = Target
+        Catch
+            EDSDK.EdsRelease(_Stream)
+            _Stream = IntPtr.Zero
+            Throw
         Finally
         End Try
     End Sub
@@ -150,8 +157,8 @@ Public Class File
         thumbnailStream = IntPtr.Zero
 
         Try
-            EDSDK.EdsCreateMemoryStream(0, thumbnailStream)
-            EDSDK.EdsDownloadThumbnail(_Pointer, thumbnailStream)
+            SDK.ThrowOnError(EDSDK.EdsCreateMemoryStream(0, thumbnailStream))
+            SDK.ThrowOnError(EDSDK.EdsDownloadThumbnail(_Pointer, thumbnailStream))
             myImage = New Image(thumbnailStream, Me)
         Finally
             If thumbnailStream <> IntPtr.Zero Then
