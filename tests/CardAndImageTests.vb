@@ -205,7 +205,11 @@ Public Class CardAndImageTests
         Dim Raw As String = Path.Combine(Folder, "IMG_0042.CR2")
         IO.File.Copy(Path.Combine(_Folder, "scene.jpg"), Raw)
 
-        Assert.True(EDSAL.Camera.Convert_RAW_2_TIF(Raw, Path.Combine(Folder, "none.icc"), 0, 0))
+        Dim Profile As String = Path.Combine(Folder, "sRGB.icc")
+        IO.File.WriteAllBytes(Profile, New Byte(127) {})
+        Assert.False(EDSAL.Camera.Convert_RAW_2_TIF(Path.Combine(Folder, "IMG_0043.CR2"), Profile, 0, 0))
+        Assert.False(IO.File.Exists(Path.Combine(Folder, "IMG_0043.tif")))
+        Assert.True(EDSAL.Camera.Convert_RAW_2_TIF(Raw, Profile, 0, 0))
 
         Using Tiff As Drawing.Image = Drawing.Image.FromFile(Path.Combine(Folder, "IMG_0042.tif"))
             Assert.Equal(Imaging.ImageFormat.Tiff, Tiff.RawFormat)

@@ -357,6 +357,7 @@ Public Class Camera
                         OnCustomFunctionChange()
                     Case PropertyIDEnum.UserManualWhiteBalanceData 'Lists as "CustomWBCaption" in the EDSDKTypes.vb class
                         OnCustomWBCaptionChange()
+                        OnUserManualWhiteBalanceDataChange()
                     Case PropertyIDEnum.DataInputTransmission
                         OnDataInputTransmissionChange()
                     Case PropertyIDEnum.DateTime
@@ -1795,7 +1796,8 @@ Public Class Camera
     End Property
     ''' <summary>
     ''' Writes a TIFF next to the RAW file, using the given ICC profile and a white-balance point
-    ''' built from xWB and yWB. Each SDK call overwrites err.
+    ''' built from xWB and yWB. Each SDK step runs only when the one before succeeded, and the
+    ''' result is whether all of them did.
     ''' </summary>
     Public Shared Function Convert_RAW_2_TIF(ByVal raw_file As String, ByVal icc_profile As String, ByVal xWB As Integer, ByVal yWB As Integer) As Boolean
         Dim localstream As New IntPtr
@@ -1809,8 +1811,8 @@ Public Class Camera
         Dim tifName As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(raw_file), System.IO.Path.GetFileNameWithoutExtension(raw_file)) & ".tif"
         Try
             err = EDSDK.EdsCreateFileStream(raw_file, 2, 0, localstream)
-            err = EDSDK.EdsCreateImageRef(localstream, localimage)
-            err = EDSDK.EdsCreateFileStream(icc_profile, 2, 0, localiccstream)
+            If err = EDSDKTypes.EdsError.EDS_ERR_OK Then err = EDSDK.EdsCreateImageRef(localstream, localimage)
+            If err = EDSDKTypes.EdsError.EDS_ERR_OK Then err = EDSDK.EdsCreateFileStream(icc_profile, 2, 0, localiccstream)
             localoptions.iccProfileStream = localiccstream
 
             ' The two arguments become the x and y of a single point that is written to the image
@@ -1818,9 +1820,9 @@ Public Class Camera
             Dim sqe As EDSDKTypes.EdsPoint
             sqe.x = xWB
             sqe.y = yWB
-            err = EDSDK.EdsSetPropertyData(localimage, &H301UI, 0, 8, sqe)
-            err = EDSDK.EdsCreateFileStream(tifName, 1, 1, localoutstream)
-            err = EDSDK.EdsSaveImage(localimage, EDSDKTypes.EdsTargetImageType.kEdsTargetImageType_TIFF, localoptions, localoutstream)
+            If err = EDSDKTypes.EdsError.EDS_ERR_OK Then err = EDSDK.EdsSetPropertyData(localimage, &H301UI, 0, 8, sqe)
+            If err = EDSDKTypes.EdsError.EDS_ERR_OK Then err = EDSDK.EdsCreateFileStream(tifName, 1, 1, localoutstream)
+            If err = EDSDKTypes.EdsError.EDS_ERR_OK Then err = EDSDK.EdsSaveImage(localimage, EDSDKTypes.EdsTargetImageType.kEdsTargetImageType_TIFF, localoptions, localoutstream)
             Return err = EDSDKTypes.EdsError.EDS_ERR_OK
         Catch ex As Exception
             MsgBox(ex.Message)
