@@ -27,6 +27,7 @@ Public Class CameraTests
         Assert.InRange(_Camera.ShutterCounter, 100L, 200L)
         Assert.Equal(75, _Camera.Battery.Level)
         Assert.Equal(2, _Camera.Battery.Quality)
+        Assert.Equal(75, SDK.GetIntegerProperty(_Camera.Pointer, PropertyIDEnum.BatteryLevel))
     End Sub
 
     <Fact>
@@ -60,6 +61,8 @@ Public Class CameraTests
             Assert.Equal(Text.Substring(0, 63), Sample.GetProperty(PropertyIDEnum.Artist))
             Assert.Equal(("(c) " & Text).Substring(0, 63), Sample.GetProperty(PropertyIDEnum.Copyright))
             Assert.Equal(Text.Substring(0, 31), Sample.OwnerName)
+            ' A write that cannot be made reports an error, not 0.
+            Assert.NotEqual(0UI, Sample.SetProperty(&H4UI, Nothing, 0))
         Finally
             Unplug("Sample Camera")
         End Try

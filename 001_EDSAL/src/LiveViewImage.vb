@@ -107,9 +107,10 @@ Public Class LiveViewImage
 #Region " Private methods "
 
     ''' <summary>
-    ''' A zero handle is skipped, so this can be called for handles that were never created.
+    ''' A zero handle is skipped, so this can be called for handles that were never created. The
+    ''' caller's handle is set to zero, so it is never released twice.
     ''' </summary>
-    Private Sub Release(ByVal Pointer As IntPtr)
+    Private Sub Release(ByRef Pointer As IntPtr)
         If Pointer <> IntPtr.Zero Then
             EDSDK.EdsRelease(Pointer)
             Pointer = IntPtr.Zero

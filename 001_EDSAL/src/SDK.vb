@@ -52,11 +52,13 @@ Public Class SDK : Implements IDisposable
             ' The first read enumerates the connected cameras. Later additions come from
             ' RefreshCameraList, and removals come from the Shutdown handler.
             With Instance
-                If ._Cameras Is Nothing Then
-                    'get the initial list of cameras
-                    ._Cameras = New DisposableList(Of Camera)
-                    .RegisterCameras(.GetCameraList)
-                End If
+                SyncLock Instance
+                    If ._Cameras Is Nothing Then
+                        'get the initial list of cameras
+                        ._Cameras = New DisposableList(Of Camera)
+                        .RegisterCameras(.GetCameraList)
+                    End If
+                End SyncLock
                 ' This is a read-only view over the live list, so callers see later additions and
                 ' removals but cannot change the list.
                 Return ._Cameras.AsReadOnly
@@ -183,34 +185,37 @@ Public Class SDK : Implements IDisposable
 
     ''' <summary>Refresh the list of connected cameras.</summary>
     Protected Sub RefreshCameraList()
-        'do we have at least one camera connected
-        Dim CameraList As List(Of Camera) = Me.GetCameraList
+        ' Cameras is read on the caller's thread while this runs on a pool thread.
+        SyncLock Me
+            'do we have at least one camera connected
+            Dim CameraList As List(Of Camera) = Me.GetCameraList
 
-        'check #cameras
-        If CameraList.Count > 0 Then
-            'check for first initialization
-            If Me._Cameras Is Nothing Then
-                'get the initial list of cameras
-                Me._Cameras = New DisposableList(Of Camera)
-                ' This branch is used when a camera connects before Cameras was ever read.
-                Me.RegisterCameras(CameraList)
-            Else
-                'get a list of all new cameras
-                Dim NewCameras As New List(Of Camera)
-                For Each Camera As Camera In CameraList
-                    ' GetCameraList builds new Camera objects on every call, so an already
-                    ' registered camera is skipped only if Camera.Equals matches it. Cameras
-                    ' missing from CameraList are not removed here; removal happens only through
-                    ' their Shutdown event.
-                    If Me._Cameras.Contains(Camera) = False Then NewCameras.Add(Camera)
-                Next
+            'check #cameras
+            If CameraList.Count > 0 Then
+                'check for first initialization
+                If Me._Cameras Is Nothing Then
+                    'get the initial list of cameras
+                    Me._Cameras = New DisposableList(Of Camera)
+                    ' This branch is used when a camera connects before Cameras was ever read.
+                    Me.RegisterCameras(CameraList)
+                Else
+                    'get a list of all new cameras
+                    Dim NewCameras As New List(Of Camera)
+                    For Each Camera As Camera In CameraList
+                        ' GetCameraList builds new Camera objects on every call, so an already
+                        ' registered camera is skipped only if Camera.Equals matches it. Cameras
+                        ' missing from CameraList are not removed here; removal happens only through
+                        ' their Shutdown event.
+                        If Me._Cameras.Contains(Camera) = False Then NewCameras.Add(Camera) Else Camera.Dispose()
+                    Next
 
-                'check #new cameras
-                If NewCameras.Count > 0 Then
-                    Me.RegisterCameras(NewCameras)
+                    'check #new cameras
+                    If NewCameras.Count > 0 Then
+                        Me.RegisterCameras(NewCameras)
+                    End If
                 End If
             End If
-        End If
+        End SyncLock
     End Sub
 
     ''' <summary>Registers a list of cameras.</summary>
@@ -438,7 +443,7 @@ Public Class SDK : Implements IDisposable
     ''' </summary>
     Public Shared Function GetIntegerProperty(ByVal Pointer As IntPtr, ByVal PropertyId As PropertyIDEnum, Optional ByVal InParam As Integer = 0) As Object
         Dim Value As Integer = 0
-        Dim Size As Integer
+        Dim Size As Integer = 4
         Dim ResultType As Type = Nothing
         Dim BufferIntPtr As IntPtr
 
@@ -544,6 +549,7 @@ Public Class SDK : Implements IDisposable
                             End Select
 
                             If ResultType Is Nothing Then
+                                Trace.Unindent()
                                 Return "Unknown ResultType in SDK.GetProperty"
                             End If
 

@@ -103,7 +103,9 @@ Public MustInherit Class SDKObject
                 End Select
                 Value = EDSDK.EdsSetPropertyData(_Pointer, PropertyId, Param, Size, Buffer)
             Catch ex As Exception
-
+                ' Data that cannot be written as the camera's type, or a type with no conversion
+                ' here, reports an error instead of 0.
+                Value = EdsError.EDS_ERR_INVALID_PARAMETER
             Finally
                 ' Runs on every path once the size query succeeded, including the early string
                 ' return. There Buffer is still IntPtr.Zero, which FreeHGlobal ignores.
