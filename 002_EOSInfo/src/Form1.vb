@@ -79,8 +79,9 @@ Public Class Form1
   End Sub
 
   Private Sub AboutButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AboutButton.Click
-    Dim dlg As New AboutBox1
-    dlg.ShowDialog()
+    Using dlg As New AboutBox1
+      dlg.ShowDialog()
+    End Using
   End Sub
 
   Private Sub RefreshButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RefreshButton.Click

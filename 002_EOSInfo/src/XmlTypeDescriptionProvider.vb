@@ -40,6 +40,7 @@ Public Class XmlTypeDescriptionProvider(Of T)
             _Config = value
             If _Config IsNot Nothing Then
                 _Descriptors = Nothing
+                _DefaultPropertyChecked = False
             End If
         End Set
     End Property
@@ -50,6 +51,7 @@ Public Class XmlTypeDescriptionProvider(Of T)
         Set(ByVal value As Integer)
             If value <> _Level Then
                 _Descriptors = Nothing
+                _DefaultPropertyChecked = False
                 _Level = value
             End If
         End Set
@@ -61,6 +63,7 @@ Public Class XmlTypeDescriptionProvider(Of T)
         Set(ByVal value As String)
             If value <> _ActiveViews Then
                 _Descriptors = Nothing
+                _DefaultPropertyChecked = False
                 _ActiveViews = value
             End If
         End Set
@@ -74,15 +77,15 @@ Public Class XmlTypeDescriptionProvider(Of T)
         ' Give each Category a unique Name by preceding it with a different number of invisible characters
         xl = _Config.SelectNodes("/TypeDescriptor//*[local-name()='xCategory']")
         ' The first category in document order gets Count prefixes and the last gets one. For
-        ' example, three categories get 3, 2 and 1. Attributes are changed in place, so every
-        ' rebuild adds further prefixes to the same elements.
+        ' example, three categories get 3, 2 and 1. Attributes are changed in place, so the prefixes
+        ' of an earlier build are taken off first.
         i = xl.Count - 1
         For Each xe In xl
             txt = String.Empty
             For j As Integer = 0 To i
                 txt &= ChrW(&H200B) ' U+200B zero-width space, so that equal category names stay apart and nothing visible is shown
             Next
-            xe.SetAttribute("Name", txt & xe.GetAttribute("Name"))
+            xe.SetAttribute("Name", txt & xe.GetAttribute("Name").TrimStart(ChrW(&H200B)))
             i -= 1
         Next
 
@@ -105,7 +108,7 @@ Public Class XmlTypeDescriptionProvider(Of T)
     End Property
     ''' <summary>
     ''' Resolved once by a case-insensitive name match on the DefaultProperty attribute. The result
-    ''' stays Nothing if no name matches, and it is not looked up again after Config changes.
+    ''' stays Nothing if no name matches, and it is looked up again once the descriptors are rebuilt.
     ''' </summary>
     Public Function GetDefaultProperty() As PropertyDescriptor
         If _DefaultPropertyChecked = False Then
