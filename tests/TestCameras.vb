@@ -53,7 +53,7 @@ Public Module TestCameras
     ''' scene.jpg, and card CF holding DCIM/100CANON/IMG_0001.JPG. Returns the folder.
     ''' </summary>
     Public Function MakeCamera(ByVal Parent As String, ByVal Name As String, Optional ByVal Text As String = Properties) As String
-        Dim Folder As String = Path.Combine(Parent, Name & ".new")
+        Dim Folder As String = Path.Combine(NewFolder(), Name)
         Dim Card As String = Path.Combine(Folder, "CF", "DCIM", "100CANON")
         Directory.CreateDirectory(Card)
         File.WriteAllText(Path.Combine(Folder, "properties.txt"), Text)
@@ -64,7 +64,8 @@ Public Module TestCameras
             Scene.Save(Path.Combine(Folder, "scene.jpg"), Imaging.ImageFormat.Jpeg)
         End Using
         File.Copy(Path.Combine(Folder, "scene.jpg"), Path.Combine(Card, "IMG_0001.JPG"))
-        ' Renamed when complete, so the stand-in never sees a half-made camera.
+        ' Made in a folder of its own and moved in when complete, so the stand-in never sees a
+        ' half-made camera, nor one under another name.
         Directory.Move(Folder, Path.Combine(Parent, Name))
         Return Path.Combine(Parent, Name)
     End Function
