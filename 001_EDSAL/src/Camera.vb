@@ -44,10 +44,9 @@ Public Class Camera
 
         ' Handlers are registered only after the session is open. The delegates come from the
         ' fields initialized at declaration, so they already exist when the constructor body runs.
-        EDSDK.EdsSetPropertyEventHandler(_Pointer, &H100, PropertyEventHandler, 0)
-        EDSDK.EdsSetObjectEventHandler(_Pointer, &H200, ObjectEventHandler, 0)
-        ' &H300 is StateEventTypeEnum.All, so every state event reaches OnStateEvent.
-        EDSDK.EdsSetCameraStateEventHandler(_Pointer, &H300, StateEventHandler, 0)
+        EDSDK.EdsSetPropertyEventHandler(_Pointer, PropertyEventTypeEnum.All, PropertyEventHandler, 0)
+        EDSDK.EdsSetObjectEventHandler(_Pointer, ObjectEventTypeEnum.All, ObjectEventHandler, 0)
+        EDSDK.EdsSetCameraStateEventHandler(_Pointer, StateEventTypeEnum.All, StateEventHandler, 0)
     End Sub
 
     ''' <summary>
@@ -290,23 +289,23 @@ Public Class Camera
             RaiseEvent GenericPropertyEvent(Me, New GenericPropertyEventArgs(EventID, PropertyID, Parameter))
         End If
         If _PropertyEventDisposition And EventDispositionEnum.Detailed = EventDispositionEnum.Detailed Then
-            ' Events with ID &H102 are treated as changes to the set of allowed values, not to the
-            ' current value. Only the six properties that have a Valid list are handled, and each
-            ' handler clears that list's cache. Any other property ID with this event ID is
+            ' PropertyDescChanged events are treated as changes to the set of allowed values, not
+            ' to the current value. Only the six properties that have a Valid list are handled, and
+            ' each handler clears that list's cache. Any other property ID with this event ID is
             ' ignored apart from the generic event.
-            If EventID = &H102 Then
+            If EventID = PropertyEventTypeEnum.PropertyDescChanged Then
                 Select Case PropertyID
-                    Case &H400 'PropertyIDEnum.AEMode
+                    Case PropertyIDEnum.AEMode
                         OnValidAEModesChange()
-                    Case &H402 'PropertyIDEnum.ISOSpeed
+                    Case PropertyIDEnum.ISOSpeed
                         OnValidISOSpeedsChange()
-                    Case &H403 'PropertyIDEnum.MeteringMode
+                    Case PropertyIDEnum.MeteringMode
                         OnValidMeteringModesChange()
-                    Case &H405 'PropertyIDEnum.Aperture
+                    Case PropertyIDEnum.Aperture
                         OnValidAperturesChange()
-                    Case &H406 'PropertyIDEnum.ShutterSpeed
+                    Case PropertyIDEnum.ShutterSpeed
                         OnValidShutterSpeedsChange()
-                    Case &H407 'PropertyIDEnum.ExposureCompensation
+                    Case PropertyIDEnum.ExposureCompensation
                         OnValidExposureCompensationsChange()
                 End Select
             Else
@@ -1205,7 +1204,7 @@ Public Class Camera
             End If
             ' The cached value changes only when the camera accepts the write (result 0). A failed
             ' write leaves the previous value.
-            If SetProperty(&H4UI, value, 0) = 0 Then _OwnerName = value
+            If SetProperty(PropertyIDEnum.OwnerName, value, 0) = 0 Then _OwnerName = value
         End Set
     End Property
     <System.ComponentModel.Category("Information")>
@@ -1236,7 +1235,7 @@ Public Class Camera
             If Not value Is Nothing Then
                 If value.Length > &H3F Then value = value.Substring(0, &H3F)
             End If
-            If SetProperty(&H418UI, value, 0) = 0 Then _Artist = value
+            If SetProperty(PropertyIDEnum.Artist, value, 0) = 0 Then _Artist = value
         End Set
     End Property
     Public Property Copyright As String
@@ -1248,7 +1247,7 @@ Public Class Camera
             If Not value Is Nothing Then
                 If value.Length > &H3F Then value = value.Substring(0, &H3F)
             End If
-            If SetProperty(&H419UI, value, 0) = 0 Then _Copyright = value
+            If SetProperty(PropertyIDEnum.Copyright, value, 0) = 0 Then _Copyright = value
         End Set
     End Property
     <System.ComponentModel.Category("Information")>
@@ -1718,7 +1717,7 @@ Public Class Camera
     End Function
     ''' <summary>
     ''' Each Valid list is built on first read from the camera's property description, with
-    ''' numElements entries. It stays cached until the matching &amp;H102 property event clears it.
+    ''' numElements entries. It stays cached until the matching PropertyDescChanged event clears it.
     ''' </summary>
     Public ReadOnly Property ValidAEModes As List(Of AEModeEnum)
         Get
@@ -1810,9 +1809,9 @@ Public Class Camera
         ' shots folder becomes IMG_0001.tif in that folder.
         Dim tifName As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(raw_file), System.IO.Path.GetFileNameWithoutExtension(raw_file)) & ".tif"
         Try
-            err = EDSDK.EdsCreateFileStream(raw_file, 2, 0, localstream)
+            err = EDSDK.EdsCreateFileStream(raw_file, EDSDKTypes.EdsFileCreateDisposition.kEdsFileCreateDisposition_OpenExisting, EDSDKTypes.EdsAccess.kEdsAccess_Read, localstream)
             If err = EDSDKTypes.EdsError.EDS_ERR_OK Then err = EDSDK.EdsCreateImageRef(localstream, localimage)
-            If err = EDSDKTypes.EdsError.EDS_ERR_OK Then err = EDSDK.EdsCreateFileStream(icc_profile, 2, 0, localiccstream)
+            If err = EDSDKTypes.EdsError.EDS_ERR_OK Then err = EDSDK.EdsCreateFileStream(icc_profile, EDSDKTypes.EdsFileCreateDisposition.kEdsFileCreateDisposition_OpenExisting, EDSDKTypes.EdsAccess.kEdsAccess_Read, localiccstream)
             localoptions.iccProfileStream = localiccstream
 
             ' The two arguments become the x and y of a single point that is written to the image
@@ -1820,8 +1819,8 @@ Public Class Camera
             Dim sqe As EDSDKTypes.EdsPoint
             sqe.x = xWB
             sqe.y = yWB
-            If err = EDSDKTypes.EdsError.EDS_ERR_OK Then err = EDSDK.EdsSetPropertyData(localimage, &H301UI, 0, 8, sqe)
-            If err = EDSDKTypes.EdsError.EDS_ERR_OK Then err = EDSDK.EdsCreateFileStream(tifName, 1, 1, localoutstream)
+            If err = EDSDKTypes.EdsError.EDS_ERR_OK Then err = EDSDK.EdsSetPropertyData(localimage, PropertyIDEnum.ClickWBPoint, 0, 8, sqe)
+            If err = EDSDKTypes.EdsError.EDS_ERR_OK Then err = EDSDK.EdsCreateFileStream(tifName, EDSDKTypes.EdsFileCreateDisposition.kEdsFileCreateDisposition_CreateAlways, EDSDKTypes.EdsAccess.kEdsAccess_Write, localoutstream)
             If err = EDSDKTypes.EdsError.EDS_ERR_OK Then err = EDSDK.EdsSaveImage(localimage, EDSDKTypes.EdsTargetImageType.kEdsTargetImageType_TIFF, localoptions, localoutstream)
             Return err = EDSDKTypes.EdsError.EDS_ERR_OK
         Catch ex As Exception

@@ -265,9 +265,7 @@ Public Class Image
             Return GetProperty(PropertyIDEnum.WhiteBalance, 0)
         End Get
         Set(value As WhiteBalanceEnum)
-            ' Writes use a literal ID while the getter goes through PropertyIDEnum; both must name
-            ' the same property, or reads and writes diverge.
-            SetProperty(&H106UI, value)
+            SetProperty(PropertyIDEnum.WhiteBalance, value)
         End Set
     End Property
 
@@ -276,7 +274,7 @@ Public Class Image
             Return GetProperty(PropertyIDEnum.ColorTemperature, 0)
         End Get
         Set(value As Integer)
-            SetProperty(&H107UI, value)
+            SetProperty(PropertyIDEnum.ColorTemperature, value)
         End Set
     End Property
 
@@ -302,7 +300,7 @@ Public Class Image
             Return GetProperty(PropertyIdEnum.Linear, 0)
         End Get
         Set(value As Boolean)
-            SetProperty(&H300UI, value)
+            SetProperty(PropertyIDEnum.Linear, value)
         End Set
     End Property
 
@@ -311,7 +309,7 @@ Public Class Image
             Return GetProperty(PropertyIDEnum.ColorSaturation, 0)
         End Get
         Set(value As UInt32)
-            SetProperty(&H10AUI, value)
+            SetProperty(PropertyIDEnum.ColorSaturation, value)
         End Set
     End Property
 
@@ -320,7 +318,7 @@ Public Class Image
             Return GetProperty(PropertyIdEnum.ColorMatrix, 0)
         End Get
         Set(value As ColorMatrixEnum)
-            SetProperty(&H113UI, value)
+            SetProperty(PropertyIDEnum.ColorMatrix, value)
         End Set
     End Property
 

@@ -89,9 +89,9 @@ Public MustInherit Class SDKObject
                                 'These have been identified by Canon as kEdsDataType_Unknown
                                 'I've checked with the 6D and found that these are the types that should be marshalled
                                 Select Case PropertyId
-                                    Case 1287
+                                    Case PropertyIDEnum.Evf_Zoom
                                         ResultType = GetType(Integer)
-                                    Case 1288, 1291
+                                    Case PropertyIDEnum.Evf_ZoomPosition, PropertyIDEnum.Evf_ImagePosition
                                         ResultType = GetType(Point)
                                 End Select
                         End Select
