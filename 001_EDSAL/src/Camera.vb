@@ -25,9 +25,9 @@ Public Class Camera
     Sub New(ByVal Pointer As IntPtr)
         MyBase.New(Pointer)
 
-        Dim dvu As EDSDKTypes.EdsDeviceInfo
-        dvu = New EDSDKTypes.EdsDeviceInfo
-        If SDK.IsError(EDSDK.EdsGetDeviceInfo(Pointer, dvu)) Then
+        Dim DeviceInfo As EDSDKTypes.EdsDeviceInfo
+        DeviceInfo = New EDSDKTypes.EdsDeviceInfo
+        If SDK.IsError(EDSDK.EdsGetDeviceInfo(Pointer, DeviceInfo)) Then
             Throw New CameraInitializationException(My.Resources.GetDeviceInfoException)
         End If
 
@@ -38,9 +38,9 @@ Public Class Camera
         ' Port, description and subtype are set only after both SDK calls succeed. ToString
         ' depends on _Description.
         _Pointer = Pointer
-        _PortName = dvu.szPortName
-        _Description = dvu.szDeviceDescription
-        _SubType = dvu.DeviceSubType
+        _PortName = DeviceInfo.szPortName
+        _Description = DeviceInfo.szDeviceDescription
+        _SubType = DeviceInfo.DeviceSubType
 
         ' Handlers are registered only after the session is open. The delegates come from the
         ' fields initialized at declaration, so they already exist when the constructor body runs.
@@ -1710,10 +1710,10 @@ Public Class Camera
     ' Note: PropertyID is the same value as EdsPropertyID enumeration in EDSDKTypes.vb.
     Private Function GetPropertyDescriptions(PropertyId As PropertyIDEnum) As EDSDKTypes.EdsPropertyDesc
         Dim err As UInteger
-        Dim dframe As EDSDKTypes.EdsPropertyDesc
-        dframe = New EDSDKTypes.EdsPropertyDesc
-        err = CUInt(EDSDK.EdsGetPropertyDesc(_Pointer, CInt(PropertyId), dframe))
-        Return dframe
+        Dim PropertyDesc As EDSDKTypes.EdsPropertyDesc
+        PropertyDesc = New EDSDKTypes.EdsPropertyDesc
+        err = CUInt(EDSDK.EdsGetPropertyDesc(_Pointer, CInt(PropertyId), PropertyDesc))
+        Return PropertyDesc
     End Function
     ''' <summary>
     ''' Each Valid list is built on first read from the camera's property description, with
@@ -1816,10 +1816,10 @@ Public Class Camera
 
             ' The two arguments become the x and y of a single point that is written to the image
             ' before saving.
-            Dim sqe As EDSDKTypes.EdsPoint
-            sqe.x = xWB
-            sqe.y = yWB
-            If err = EDSDKTypes.EdsError.EDS_ERR_OK Then err = EDSDK.EdsSetPropertyData(localimage, PropertyIDEnum.ClickWBPoint, 0, 8, sqe)
+            Dim WhiteBalancePoint As EDSDKTypes.EdsPoint
+            WhiteBalancePoint.x = xWB
+            WhiteBalancePoint.y = yWB
+            If err = EDSDKTypes.EdsError.EDS_ERR_OK Then err = EDSDK.EdsSetPropertyData(localimage, PropertyIDEnum.ClickWBPoint, 0, 8, WhiteBalancePoint)
             If err = EDSDKTypes.EdsError.EDS_ERR_OK Then err = EDSDK.EdsCreateFileStream(tifName, EDSDKTypes.EdsFileCreateDisposition.kEdsFileCreateDisposition_CreateAlways, EDSDKTypes.EdsAccess.kEdsAccess_Write, localoutstream)
             If err = EDSDKTypes.EdsError.EDS_ERR_OK Then err = EDSDK.EdsSaveImage(localimage, EDSDKTypes.EdsTargetImageType.kEdsTargetImageType_TIFF, localoptions, localoutstream)
             Return err = EDSDKTypes.EdsError.EDS_ERR_OK

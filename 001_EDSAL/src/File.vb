@@ -184,21 +184,21 @@ Public Class File
     Public ReadOnly Property Bytes As Byte()
         Get
             Dim ByteArray() As Byte = Nothing
-            Dim P As IntPtr
-            Dim l As UInt32
-            Dim p0 As UInt32
+            Dim DataPointer As IntPtr
+            Dim Length As UInt32
+            Dim Position As UInt32
 
             ' Copies the whole stream from its start, then seeks back to the saved position so
             ' later stream reads are not disturbed. Without a stream the result is Nothing.
             If _Stream <> IntPtr.Zero Then
-                EDSDK.EdsGetPosition(_Stream, p0)
-                EDSDK.EdsGetLength(_Stream, l)
+                EDSDK.EdsGetPosition(_Stream, Position)
+                EDSDK.EdsGetLength(_Stream, Length)
                 ' ReDim takes the upper bound, so a 1000-byte stream gives elements 0 to 999.
-                ReDim ByteArray(l - 1)
-                P = IntPtr.Zero
-                EDSDK.EdsGetPointer(_Stream, P)
-                Marshal.Copy(P, ByteArray, 0, l)
-                EDSDK.EdsSeek(_Stream, p0, EDSDKTypes.EdsSeekOrigin.kEdsSeek_Begin)
+                ReDim ByteArray(Length - 1)
+                DataPointer = IntPtr.Zero
+                EDSDK.EdsGetPointer(_Stream, DataPointer)
+                Marshal.Copy(DataPointer, ByteArray, 0, Length)
+                EDSDK.EdsSeek(_Stream, Position, EDSDKTypes.EdsSeekOrigin.kEdsSeek_Begin)
             End If
             Return ByteArray
         End Get

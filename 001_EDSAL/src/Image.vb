@@ -403,12 +403,12 @@ Public Class Image
     Public Function GetImage2() As System.Drawing.Image
         Dim Err As UInteger
         ' GetTempFileName creates an empty file, which CreateAlways then overwrites with the JPEG.
-        Dim Context As String = System.IO.Path.GetTempFileName
+        Dim TempFile As String = System.IO.Path.GetTempFileName
         Dim JPEG As IntPtr
         Dim Setting As EdsSaveImageSetting
 
         Err = EDSDK.EdsCreateFileStream(
-            Context,
+            TempFile,
             EdsFileCreateDisposition.kEdsFileCreateDisposition_CreateAlways,
             EdsAccess.kEdsAccess_ReadWrite,
             JPEG
@@ -424,16 +424,16 @@ Public Class Image
         ' The stream is released before loading. Image.FromFile keeps the temp file locked until
         ' the loaded image is disposed, so the picture is copied and the temp file deleted.
         EDSDK.EdsRelease(JPEG)
-        Using Saved As Drawing.Image = Drawing.Image.FromFile(Context)
+        Using Saved As Drawing.Image = Drawing.Image.FromFile(TempFile)
             GetImage2 = New Bitmap(Saved)
         End Using
-        IO.File.Delete(Context)
+        IO.File.Delete(TempFile)
     End Function
 
     Public Function GetImage3() As System.Drawing.Image
         Dim ImageType As UInt32
         Dim Err As UInteger
-        Dim Image As EdsImageInfo
+        Dim Info As EdsImageInfo
         Dim mSize As EdsSize
         Dim mLength As UInteger
         Dim mStream As IntPtr
@@ -441,9 +441,9 @@ Public Class Image
         EDSDK.EdsGetImageInfo(
             _Pointer,
             EDSDKTypes.EdsImageSource.kEdsImageSrc_RAWFullView,
-            Image
+            Info
         )
-        mSize = Image.effectiveRect.size
+        mSize = Info.effectiveRect.size
         ' Rounds the row length up to a multiple of 4, as the SDK writes each row and GDI+
         ' requires: width 5 gives 15 bytes, stored as 16.
         Dim stride As Integer = (mSize.width * 3 + 3) And -4
@@ -463,7 +463,7 @@ Public Class Image
             _Pointer,
             EdsImageSource.kEdsImageSrc_RAWFullView,
             ImageType,
-            Image.effectiveRect,
+            Info.effectiveRect,
             mSize,
             mStream
         )
@@ -471,15 +471,15 @@ Public Class Image
         ' Correct for endianness
         '
 
-        Dim TC As Integer
-        Dim Sel0 As Byte
+        Dim Offset As Integer
+        Dim Red As Byte
         ' Swaps the first and third byte of every 3-byte pixel of each row, because GDI+
         ' Format24bppRgb stores blue first in memory: bytes 10,20,30 become 30,20,10.
         For Row As Integer = 0 To mSize.height - 1
-            For TC = Row * stride To Row * stride + mSize.width * 3 - 3 Step 3
-                Sel0 = ByteArray(TC)
-                ByteArray(TC) = ByteArray(TC + 2)
-                ByteArray(TC + 2) = Sel0
+            For Offset = Row * stride To Row * stride + mSize.width * 3 - 3 Step 3
+                Red = ByteArray(Offset)
+                ByteArray(Offset) = ByteArray(Offset + 2)
+                ByteArray(Offset + 2) = Red
             Next
         Next
         Dim dataPointer As New IntPtr
@@ -497,7 +497,7 @@ Public Class Image
     Public Function GetImage4() As System.Drawing.Image
         Dim ImageType As UInt32
         Dim Err As UInteger
-        Dim Image As EdsImageInfo
+        Dim Info As EdsImageInfo
         Dim mSize As EdsSize
         Dim mLength As UInteger
         Dim mStream As IntPtr
@@ -505,9 +505,9 @@ Public Class Image
         EDSDK.EdsGetImageInfo(
             _Pointer,
             EDSDKTypes.EdsImageSource.kEdsImageSrc_RAWFullView,
-            Image
+            Info
         )
-        mSize = Image.effectiveRect.size
+        mSize = Info.effectiveRect.size
         ' Each row rounded up to a multiple of 4 bytes, as in GetImage3.
         Dim stride As Integer = (mSize.width * 6 + 3) And -4
         ' Two bytes per component for RGB16: 3 components at 6000 x 4000 need 144,000,000 bytes.
@@ -524,7 +524,7 @@ Public Class Image
             _Pointer,
             EdsImageSource.kEdsImageSrc_RAWFullView,
             ImageType,
-            Image.effectiveRect,
+            Info.effectiveRect,
             mSize,
             mStream
         )
@@ -532,31 +532,31 @@ Public Class Image
         ' Correct for endianness
         '
 
-        Dim TC As Integer
-        Dim Sel1, Sel0 As Byte
+        Dim Offset As Integer
+        Dim RedHigh, RedLow As Byte
         ' The same channel reorder for 16-bit samples: the 2-byte first and third channels of each
         ' 6-byte pixel trade places, since Format48bppRgb also stores blue first.
         For Row As Integer = 0 To mSize.height - 1
-            For TC = Row * stride To Row * stride + mSize.width * 6 - 6 Step 6
-                Sel0 = ByteArray(TC)
-                Sel1 = ByteArray(TC + 1)
-                ByteArray(TC) = ByteArray(TC + 4)
-                ByteArray(TC + 1) = ByteArray(TC + 5)
-                ByteArray(TC + 4) = Sel0
-                ByteArray(TC + 5) = Sel1
+            For Offset = Row * stride To Row * stride + mSize.width * 6 - 6 Step 6
+                RedLow = ByteArray(Offset)
+                RedHigh = ByteArray(Offset + 1)
+                ByteArray(Offset) = ByteArray(Offset + 4)
+                ByteArray(Offset + 1) = ByteArray(Offset + 5)
+                ByteArray(Offset + 4) = RedLow
+                ByteArray(Offset + 5) = RedHigh
             Next
         Next
         Dim dataPointer As New IntPtr
         Err = EDSDK.EdsGetPointer(mStream, dataPointer)
 
-        Dim bit As Bitmap
+        Dim Picture As Bitmap
         Using Frame As New Bitmap(mSize.width, mSize.height, stride, PixelFormat.Format48bppRgb, dataPointer)
-            bit = Frame.Clone(New Rectangle(0, 0, mSize.width, mSize.height), PixelFormat.Format48bppRgb)
+            Picture = Frame.Clone(New Rectangle(0, 0, mSize.width, mSize.height), PixelFormat.Format48bppRgb)
         End Using
         EDSDK.EdsRelease(mStream)
         Pin.Free()
-        bit.Save(IO.Path.Combine(IO.Path.GetTempPath(), "bogus.bmp"))
-        Return bit
+        Picture.Save(IO.Path.Combine(IO.Path.GetTempPath(), "bogus.bmp"))
+        Return Picture
 
     End Function
 
@@ -663,53 +663,53 @@ Public Class Image
                 Marshal.WriteByte(dataPointer, Offset + 2, Red)
             Next
         Next
-        Dim Bitt As Bitmap = Nothing
+        Dim Picture As Bitmap = Nothing
         ' A failed construction returns Nothing instead of throwing, so callers must check the
         ' result.
         Try
             ' As in GetImage3, a bitmap over the stream's memory uses it in place, so the returned
             ' bitmap is a copy and the stream is released.
             Using Frame As New Bitmap(frameSize.width, frameSize.height, stride, PixelFormat.Format24bppRgb, dataPointer)
-                Bitt = Frame.Clone(New Rectangle(0, 0, frameSize.width, frameSize.height), PixelFormat.Format24bppRgb)
+                Picture = Frame.Clone(New Rectangle(0, 0, frameSize.width, frameSize.height), PixelFormat.Format24bppRgb)
             End Using
         Catch ex As Exception
 
         End Try
         EDSDK.EdsRelease(Pointer)
-        Return Bitt
+        Return Picture
     End Function
 
     Public Function GetImage9(ByVal ImagePart As EDSDKTypes.EdsImageSource) As System.Drawing.Image
 
         Dim mImageType As UInt32
         Dim Err As UInteger
-        Dim Image As EdsImageInfo
+        Dim Info As EdsImageInfo
         Dim mSize As EdsSize
         Dim mLength As UInteger
         Dim mStream As IntPtr
         EDSDK.EdsGetImageInfo(
             _Pointer,
             ImagePart,
-            Image
+            Info
         )
 
-        mSize = Image.effectiveRect.size
+        mSize = Info.effectiveRect.size
         Dim stride As Integer = (mSize.width * 3 + 3) And -4                                   ' Calculate the stride width. "*3" because RGB has three bytes.
         mLength = stride * mSize.height
 
         mImageType = EdsTargetImageType.kEdsTargetImageType_RGB
 
-        Dim byter() As Byte = New Byte(mLength) {}
-        Dim Pin As GCHandle = GCHandle.Alloc(byter, GCHandleType.Pinned)                        ' Pinned while the SDK writes it and the bitmap reads it.
+        Dim ByteArray() As Byte = New Byte(mLength) {}
+        Dim Pin As GCHandle = GCHandle.Alloc(ByteArray, GCHandleType.Pinned)                    ' Pinned while the SDK writes it and the bitmap reads it.
         mStream = IntPtr.Zero
 
-        Err = EDSDK.EdsCreateMemoryStreamFromPointer(byter, mLength, mStream)
+        Err = EDSDK.EdsCreateMemoryStreamFromPointer(ByteArray, mLength, mStream)
 
         EDSDK.EdsGetImage(
             _Pointer,
             ImagePart,
             mImageType,
-            Image.effectiveRect,
+            Info.effectiveRect,
             mSize,
             mStream
         )
@@ -717,14 +717,14 @@ Public Class Image
         ' Correct for endianness
         '
 
-        Dim TC As Integer
-        Dim log0 As Byte
+        Dim Offset As Integer
+        Dim Red As Byte
 
         For Row As Integer = 0 To mSize.height - 1
-            For TC = Row * stride To Row * stride + mSize.width * 3 - 3 Step 3
-                log0 = byter(TC)
-                byter(TC) = byter(TC + 2)
-                byter(TC + 2) = log0
+            For Offset = Row * stride To Row * stride + mSize.width * 3 - 3 Step 3
+                Red = ByteArray(Offset)
+                ByteArray(Offset) = ByteArray(Offset + 2)
+                ByteArray(Offset + 2) = Red
             Next
         Next
         Dim dataPointer As New IntPtr                                                          ' Declare a new pointer.

@@ -91,8 +91,8 @@ Public Class XmlTypeDescriptionProvider(Of T)
 
         ' Add PropertyDescriptors for all non-XCategory elements
         For Each xe In _Config.SelectNodes("/TypeDescriptor//*[local-name()!='xCategory']")
-            Dim pd2 As New XmlPropertyDescriptor(Of T)(xe)
-            _Descriptors.Add(pd2)
+            Dim Descriptor As New XmlPropertyDescriptor(Of T)(xe)
+            _Descriptors.Add(Descriptor)
         Next
     End Sub
     Public Function GetProperties() As PropertyDescriptorCollection
