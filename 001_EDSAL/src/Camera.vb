@@ -1214,8 +1214,7 @@ Public Class Camera
             ' Built as local time from the camera's fields and not cached, so each read asks the
             ' camera. Out-of-range fields make the Date constructor throw
             ' ArgumentOutOfRangeException.
-            Dim dt As Date = New Date(d.year, d.month, d.day, d.hour, d.minute, d.second, d.milliseconds, DateTimeKind.Local)
-            Return dt
+            Return New Date(d.year, d.month, d.day, d.hour, d.minute, d.second, d.milliseconds, DateTimeKind.Local)
         End Get
     End Property
 
@@ -1709,10 +1708,9 @@ Public Class Camera
 
     ' Note: PropertyID is the same value as EdsPropertyID enumeration in EDSDKTypes.vb.
     Private Function GetPropertyDescriptions(PropertyId As PropertyIDEnum) As EDSDKTypes.EdsPropertyDesc
-        Dim err As UInteger
         Dim PropertyDesc As EDSDKTypes.EdsPropertyDesc
         PropertyDesc = New EDSDKTypes.EdsPropertyDesc
-        err = CUInt(EDSDK.EdsGetPropertyDesc(_Pointer, CInt(PropertyId), PropertyDesc))
+        EDSDK.EdsGetPropertyDesc(_Pointer, PropertyId, PropertyDesc)
         Return PropertyDesc
     End Function
     ''' <summary>

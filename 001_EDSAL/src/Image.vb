@@ -123,7 +123,7 @@ Public Class Image
     End Property
 
     <Category("Information")>
-    Public ReadOnly Property [DateTime] As DateTime
+    Public ReadOnly Property DateTime As DateTime
         Get
             ' Not cached. New Date throws ArgumentOutOfRangeException if any field is out of
             ' range, for example a zeroed time with year 0 or month 0. The result is tagged Local.
@@ -297,7 +297,7 @@ Public Class Image
 
     Public Property Linear As Boolean
         Get
-            Return GetProperty(PropertyIdEnum.Linear, 0)
+            Return GetProperty(PropertyIDEnum.Linear, 0)
         End Get
         Set(value As Boolean)
             SetProperty(PropertyIDEnum.Linear, value)
@@ -315,7 +315,7 @@ Public Class Image
 
     Public Property ColorMatrix As ColorMatrixEnum
         Get
-            Return GetProperty(PropertyIdEnum.ColorMatrix, 0)
+            Return GetProperty(PropertyIDEnum.ColorMatrix, 0)
         End Get
         Set(value As ColorMatrixEnum)
             SetProperty(PropertyIDEnum.ColorMatrix, value)

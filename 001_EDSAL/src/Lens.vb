@@ -13,19 +13,19 @@ Public Class Lens
 #Region "Properties"
     Public Overridable ReadOnly Property Name As String
         Get
-            Return _Image.GetProperty(PropertyIdEnum.LensName, 0)
+            Return _Image.GetProperty(PropertyIDEnum.LensName, 0)
         End Get
     End Property
 
     Public Overridable ReadOnly Property Status As UInteger
         Get
-            Return _Image.GetProperty(PropertyIdEnum.LensStatus, 0)
+            Return _Image.GetProperty(PropertyIDEnum.LensStatus, 0)
         End Get
     End Property
 
     Public Overridable ReadOnly Property Aperture As UInteger
         Get
-            Return _Image.GetProperty(PropertyIdEnum.Aperture, 0)
+            Return _Image.GetProperty(PropertyIDEnum.Aperture, 0)
         End Get
     End Property
 
@@ -68,7 +68,7 @@ Public Class Lens
     Private ReadOnly Property FocalLengths As Double()
         Get
             If _FocalLengths Is Nothing Then
-                _FocalLengths = _Image.GetProperty(PropertyIdEnum.FocalLength, 0)
+                _FocalLengths = _Image.GetProperty(PropertyIDEnum.FocalLength, 0)
             End If
             Return _FocalLengths
         End Get

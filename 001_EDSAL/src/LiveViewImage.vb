@@ -40,8 +40,6 @@ Public Class LiveViewImage
         ' The initial size of the SDK memory stream is 2 * 1024 * 1024 = 2,097,152 bytes.
         Dim BufferSize As UInteger = 2 * 1024 * 1024  '2 MB
 
-        IStream = IntPtr.Zero
-
         'create a memorystream to contain the raw image data
         If Not SDK.IsError(EDSDK.EdsCreateMemoryStream(BufferSize, IStream)) Then
             'EdsCreateMemoryStream does not set the current position
@@ -63,18 +61,16 @@ Public Class LiveViewImage
                 Loop While TempResult = EDSDKTypes.EdsError.EDS_ERR_OBJECT_NOTREADY AndAlso _Camera.LiveViewEnabled AndAlso _Camera.LiveViewDevice = LiveViewDeviceEnum.PC
 
                 If Not SDK.IsError(TempResult) Then
-                    SizeInt = CType(Size, Integer)
-
                     EDSDK.EdsGetLength(IStream, SizeInt)
-                    Size = CType(SizeInt, UInteger)
+                    Size = SizeInt
 
                     ' An upper bound of Size gives Size + 1 elements, and Marshal.Copy fills only
                     ' the first Size bytes. For example, a 150,000 byte frame gives a 150,001 byte
                     ' array whose last byte stays zero.
-                    ReDim _Buffer(CType(Size, Integer))
+                    ReDim _Buffer(Size)
                     BufferPointer = IntPtr.Zero
                     EDSDK.EdsGetPointer(IStream, BufferPointer)
-                    Marshal.Copy(BufferPointer, _Buffer, 0, CType(Size, Integer))
+                    Marshal.Copy(BufferPointer, _Buffer, 0, Size)
 
                     'available metadata
                     _Zoom = CType(GetProperty(PropertyIDEnum.Evf_Zoom), Integer)
@@ -125,9 +121,9 @@ Public Class LiveViewImage
     ''' Call this only after a successful Fill, because _Buffer is Nothing before that. The stream
     ''' stays open because GDI+ needs it for the lifetime of the returned Image.
     ''' </summary>
-    Public Function [GetImage]() As Drawing.Image
+    Public Function GetImage() As Drawing.Image
         Dim MemoryStream As New MemoryStream(_Buffer)
-        Return Drawing.Image.[FromStream](MemoryStream, True, False)
+        Return Drawing.Image.FromStream(MemoryStream, True, False)
     End Function
 
 #End Region

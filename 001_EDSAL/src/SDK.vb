@@ -444,17 +444,15 @@ Public Class SDK : Implements IDisposable
     Public Shared Function GetIntegerProperty(ByVal Pointer As IntPtr, ByVal PropertyId As PropertyIDEnum, Optional ByVal InParam As Integer = 0) As Object
         Dim Value As Integer = 0
         Dim Size As Integer = 4
-        Dim ResultType As Type = Nothing
         Dim BufferIntPtr As IntPtr
 
         'get the value (using an integer pointer)
-        BufferIntPtr = Marshal.AllocHGlobal(4)
+        BufferIntPtr = Marshal.AllocHGlobal(Size)
 
         Try
             'if no error
             If Not SDK.IsError(EDSDK.EdsGetPropertyData(Pointer, PropertyId, InParam, Size, BufferIntPtr)) Then
-                ResultType = GetType(Integer)
-                Value = CType(Marshal.PtrToStructure(BufferIntPtr, ResultType), Integer)
+                Value = CType(Marshal.PtrToStructure(BufferIntPtr, GetType(Integer)), Integer)
             End If
         Finally
             Marshal.FreeHGlobal(BufferIntPtr)
